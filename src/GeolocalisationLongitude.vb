@@ -1,0 +1,11 @@
+Public Class GeolocalisationLongitude
+    Public Property parent As String
+    ''' <summary>
+    ''' A missing key leaves this Nothing, not zero.
+    ''' </summary>
+    Public Property value As String
+    Public Property type As String
+    Public Property subtype As String
+    Public Property hidden As String
+    Public Property time As Object
+End Class

@@ -1,0 +1,99 @@
+''' <summary>
+''' Setters store values as given. Nothing is trimmed, checked or defaulted.
+''' </summary>
+Public Class Modele2
+    Private _value As String
+
+    Property value As String
+        Get
+            Return _value
+        End Get
+        Set(value As String)
+            _value = value
+        End Set
+    End Property
+
+    Private _type As String
+
+    Property type As String
+        Get
+            Return _type
+        End Get
+        Set(value As String)
+            _type = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The array reference is stored as passed, so later changes to the caller's array show through
+    ''' valuesAsArray.
+    ''' </summary>
+    Private _valuesAsArray As String()
+
+    Property valuesAsArray As String()
+        Get
+            Return _valuesAsArray
+        End Get
+        Set(value As String())
+            _valuesAsArray = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' multiple and hidden are strings, so any text is accepted and callers must compare the text.
+    ''' </summary>
+    Private _multiple As String
+
+    Property multiple As String
+        Get
+            Return _multiple
+        End Get
+        Set(value As String)
+            _multiple = value
+        End Set
+    End Property
+
+    Private _hidden As String
+
+    Property hidden As String
+        Get
+            Return _hidden
+        End Get
+        Set(value As String)
+            _hidden = value
+        End Set
+    End Property
+
+    Private _path As String
+
+    Property path As String
+        Get
+            Return _path
+        End Get
+        Set(value As String)
+            _path = value
+        End Set
+    End Property
+
+    Private _columns As String
+
+    Property columns As String
+        Get
+            Return _columns
+        End Get
+        Set(value As String)
+            _columns = value
+        End Set
+    End Property
+
+    Private _time
+
+    Property time
+        Get
+            Return _time
+        End Get
+        Set(value)
+            _time = value
+        End Set
+    End Property
+End Class

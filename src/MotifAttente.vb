@@ -1,0 +1,13 @@
+Public Class MotifAttente
+    Public Property value As String
+    Public Property type As String
+    Public Property valuesAsArray As String()
+    ''' <summary>
+    ''' multiple is text, not Boolean; compare the string itself.
+    ''' </summary>
+    Public Property multiple As String
+    Public Property hidden As String
+    Public Property path As String
+    Public Property columns As String
+    Public Property time As Object
+End Class

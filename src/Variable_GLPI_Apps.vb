@@ -1,0 +1,12 @@
+Module Variable_GLPI_Apps
+
+#Region "VARIABLE API GLPI APP"
+
+    ''' <summary>
+    ''' Base address of the toolbox web application.
+    ''' </summary>
+    Public GLPI_APPS_URL As String = "https://glpitoolbox.societe.example"
+
+#End Region
+
+End Module
