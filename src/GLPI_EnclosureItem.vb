@@ -31,7 +31,7 @@ Public Class GLPI_EnclosureItem
             Select Case SearchResult.StatusCode
                 Case Net.HttpStatusCode.OK
                     ' Only these five fields are copied, so links stays unset.
-                    Dim N = JsonConvert.DeserializeObject(Of GLPI_RackItem)(SearchResult.Content.ToString)
+                    Dim N = JsonConvert.DeserializeObject(Of GLPI_EnclosureItem)(SearchResult.Content.ToString)
                     id = N.id
                     enclosures_id = N.enclosures_id
                     itemtype = N.itemtype

@@ -289,7 +289,7 @@ Module Procedures_Divers
 
 
         ' Setup d'une police
-        Dim font = New PdfSharp.Drawing.XFont("Roboto", 14, PdfSharp.Drawing.XFontStyle.Bold)
+        Dim font = New PdfSharp.Drawing.XFont("Roboto", 14, PdfSharp.Drawing.XFontStyleEx.Bold)
 
         'Setup du QR code à intégrer
         Dim QR_code As Image = Fonctions_QRCode.F_QRCode_Generation("https://glpitoolbox.example/qr.php?item=" & Replace(glpi_categorie, "networkequipment", "network") & "&id=" & glpi_id, 70, 70)

@@ -1,0 +1,7 @@
+Public Class VueCameraFixation
+    Public Property value As String
+    Public Property type As String
+    Public Property multiple As String
+    Public Property hidden As String
+    Public Property time As Object
+End Class
