@@ -98,6 +98,7 @@ Public Class Gestion_Listes
                 P_Chargement_GLPI_PhoneType()
                 P_Chargement_GLPI_EnclosueType()
                 P_Chargement_GLPI_RackType()
+                P_Chargement_GLPI_ClusterType()
                 P_Chargement_GLPI_ComputerModel()
                 P_Chargement_GLPI_NetworkEquipmentModel()
                 P_Chargement_GLPI_PeripheralModel()
