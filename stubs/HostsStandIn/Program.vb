@@ -19,6 +19,10 @@ Module Program
             Try
                 Dim chemin = ctx.Request.Url.AbsolutePath
                 Select Case True
+                    Case chemin.StartsWith("/rest/v3")
+                        Kizeo.Traiter(ctx, chemin, dossier)
+                    Case chemin.StartsWith("/www/api/endpoint.php")
+                        SOPlanning.Traiter(ctx, chemin, dossier)
                     Case Else
                         Repondre(ctx, 404, "{""message"":""inconnu""}")
                 End Select
