@@ -3,7 +3,7 @@ Imports System.IO
 ' J13, J14 : Kizeo Forms et SOPlanning, servis par le stand-in HostsStandIn (Donnees/kizeo.json,
 ' Donnees/soplanning.json).
 Public Class KizeoSOPlanningTests
-    Implements IClassFixture(Of HotesStandIn)
+    Implements IClassFixture(Of HotesStandIn), IDisposable
 
     Public Sub New(hotes As HotesStandIn)
         Kizeo_API_URL = hotes.Url & "/rest/v3"
@@ -47,6 +47,68 @@ Public Class KizeoSOPlanningTests
         Assert.Equal("ID8", tache.Post_SOPlanning())
         Dim lue As New SOPlanning_Task(8)
         Assert.Equal({"8", "CH042", "TEC1", "2024-07-01", "2024-07-02", "Pose"}, {lue.task_id, lue.project_id, lue.user_id, lue.start_date, lue.end_date, lue.title})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Dossier_Temporaire, True)
+    End Sub
+
+End Class
+
+' J15 : envoi de courriel au serveur SMTP aiosmtpd de Debian, qui range les messages en Maildir.
+Public Class CourrielTests
+    Implements IDisposable
+
+    Private ReadOnly boite As String = Path.Combine(Path.GetTempPath(), "j15_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly serveur As Process
+
+    Public Sub New()
+        Dim port = HotesStandIn.PortLibre()
+        serveur = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & port & " -c aiosmtpd.handlers.Mailbox " & boite) With {.UseShellExecute = False})
+        SMTP_Host = "127.0.0.1"
+        SMTP_Port = port
+        SMTP_SSL = False
+        ' Attend que le serveur écoute.
+        For essai = 1 To 100
+            Try
+                Using c As New Net.Sockets.TcpClient("127.0.0.1", port)
+                End Using
+                Exit For
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub J15_Courriel_A_Deux_Destinataires_Avec_Copie_Et_Piece_Jointe()
+        Dim pj = Path.Combine(Path.GetTempPath(), "rapport_j15.txt")
+        File.WriteAllText(pj, "Compte rendu J15")
+        P_Envoi_SMTP("a@exemple.test;b@exemple.test", "Objet J15", "<p>Contenu J15</p>", "c@exemple.test", New List(Of String) From {pj})
+        Dim message = File.ReadAllText(Directory.GetFiles(Path.Combine(boite, "new")).Single())
+        Assert.Contains("Subject: Objet J15", message)
+        Assert.Contains("To: a@exemple.test, b@exemple.test" & vbLf & "Cc: c@exemple.test", message)
+        Assert.Contains("X-RcptTo: a@exemple.test, b@exemple.test, c@exemple.test", message)
+        Assert.Contains("content-type: text/html", message)
+        Assert.Contains("<h1 style='color:dimgray;font-size:large;'>Objet J15</h1>", message)
+        Assert.Contains("<section><br><p>Contenu J15</p><br></section>", message)
+        Assert.Contains("filename=rapport_j15.txt" & vbLf & vbLf & Convert.ToBase64String(File.ReadAllBytes(pj)), message)
+    End Sub
+
+    <Fact>
+    Public Sub J15_Une_Partie_Vide_Dans_Les_Destinataires_Leve_Apres_Le_Journal()
+        Dim journal = Path.Combine(Application.StartupPath, "GLPIToolBoxUpdater.log")
+        File.Delete(journal)
+        Assert.Throws(Of ArgumentException)(Sub() P_Envoi_SMTP("a@exemple.test;", "Objet J15 vide", "<p>Rien</p>"))
+        Assert.Contains("Action :Envoi courriel SMTP 'Objet J15 vide'", File.ReadAllText(journal))
+        File.Delete(journal)
+        Assert.Empty(Directory.GetFiles(Path.Combine(boite, "new")))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not serveur.HasExited Then serveur.Kill()
+        serveur.WaitForExit()
+        Directory.Delete(boite, True)
     End Sub
 
 End Class
