@@ -29,6 +29,7 @@ Module Fontions_Document
         For Each Ligne In Document.AcroForm.Fields
             MsgBox(Ligne.ToString)
         Next
+        Return Document
 
     End Function
 

@@ -288,7 +288,8 @@ Module Procedures_Divers
     Public Sub P_Page_Etiquette(document As PdfSharp.Pdf.PdfDocument, glpi_categorie As String, glpi_id As String, glpi_inventaire As String)
 
 
-        ' Setup d'une police
+        ' Setup d'une police (le résolveur cherche son fichier parmi les polices de la machine)
+        If PdfSharp.Fonts.GlobalFontSettings.FontResolver Is Nothing Then PdfSharp.Fonts.GlobalFontSettings.FontResolver = New Police_Resolveur()
         Dim font = New PdfSharp.Drawing.XFont("Roboto", 14, PdfSharp.Drawing.XFontStyleEx.Bold)
 
         'Setup du QR code à intégrer
