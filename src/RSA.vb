@@ -51,6 +51,10 @@ Public Class RSA
         rp = csp.ExportParameters(False)
 
         Dim key As New RsaKeyParameters(False, New BigInteger(1, rp.Modulus), New BigInteger(1, rp.Exponent))
+        Dim sw As New IO.StringWriter()
+        Dim pemWriter As New PemWriter(sw)
+        pemWriter.WriteObject(key)
+        ret = sw.ToString()
 
         Return ret
     End Function
