@@ -128,13 +128,6 @@ Public Class IU_main
             If Update_soft Then
                 P_Affichage_Info("Mise à jour nécessaire", False)
 
-                'recherche arborescence local si necessaire creation
-                P_Affichage_Info("Arborescence d'installation...")
-
-                If Not System.IO.Directory.Exists(path) Then
-                    My.Computer.FileSystem.CreateDirectory(path)
-                End If
-
                 'Telechargement de la derniere version du logiciel
                 Try
                     P_Affichage_Info("Téléchargement GLPIToolBox...")
@@ -232,6 +225,13 @@ Public Class IU_main
     '==================================== MISE A JOUR GLPIToolBox ========================================================
     Private Sub P_Installer()
         BT_installer.Enabled = False
+
+        'recherche arborescence local si necessaire creation
+        P_Affichage_Info("Arborescence d'installation...")
+
+        If Not System.IO.Directory.Exists(path) Then
+            My.Computer.FileSystem.CreateDirectory(path)
+        End If
 
         'Téléchargement newtonsoft json
         Try

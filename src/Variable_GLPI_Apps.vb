@@ -5,7 +5,7 @@ Module Variable_GLPI_Apps
     ''' <summary>
     ''' Base address of the toolbox web application.
     ''' </summary>
-    Public GLPI_APPS_URL As String = "https://glpitoolbox.societe.example"
+    Public GLPI_APPS_URL As String = My.Settings.GLPI_APPS_URL
 
 #End Region
 

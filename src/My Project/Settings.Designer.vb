@@ -26,6 +26,14 @@ Namespace My
                 Me("DEBUG_Appli") = value
             End Set
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://glpitoolbox.societe.example")> _
+        Public ReadOnly Property GLPI_APPS_URL() As String
+            Get
+                Return CType(Me("GLPI_APPS_URL"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
