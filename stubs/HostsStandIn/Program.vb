@@ -19,6 +19,8 @@ Module Program
             Try
                 Dim chemin = ctx.Request.Url.AbsolutePath
                 Select Case True
+                    Case chemin.StartsWith("/apirest.php")
+                        Glpi.Traiter(ctx, dossier)
                     Case Else
                         Repondre(ctx, 404, "{""message"":""inconnu""}")
                 End Select
