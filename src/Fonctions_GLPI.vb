@@ -97,7 +97,7 @@ Module Fonctions_GLPI
     ''' from F_GLPI_InitSession_AdmUSR. The global token variable is not cleared afterwards.
     ''' </summary>
     Public Function F_GLPI_Kill_Session(Optional session_token As String = "") As Boolean
-        Dim client As New RestClient(GLPI_API_URL & "/KillSession")
+        Dim client As New RestClient(GLPI_API_URL & "/killSession")
         Dim request As New RestRequest(Method.GET)
 
         request.AddHeader("Accept", "application/json")

@@ -172,8 +172,8 @@ Public Class GLPI_Change
     ''' <param name="Id">ID du changement à interroger dans GLPI</param>
     Sub New(Id As Integer)
 
-        ' Id is used only to build the URL. Me.id is not set from it, so it stays 0 after
-        ' loading and in the error text below.
+        ' Me.id is set only from the reply, so it stays 0 in the error text below if the
+        ' request fails.
         Dim client As RestClient = New RestClient(GLPI_API_URL & "/Change/" & Id)
         Dim request As RestRequest = New RestRequest(Method.GET)
         request.AddHeader("Accept", "application/json")
@@ -188,9 +188,10 @@ Public Class GLPI_Change
 
             Select Case response.StatusCode
                 Case HttpStatusCode.OK
-                    ' The body is read as a GLPI_Project and then used through late binding.
+                    ' The body is used through late binding.
                     ' Only the fields copied below are filled; all others keep their defaults.
-                    Dim json As Object = JsonConvert.DeserializeObject(Of GLPI_Project)(response.Content.ToString())
+                    Dim json As Object = JsonConvert.DeserializeObject(Of GLPI_Change)(response.Content.ToString())
+                    Me.id = json.id
                     Me.name = json.name
                     Me.status = json.status
                     Me.priority = json.priority
@@ -201,7 +202,7 @@ Public Class GLPI_Change
                     Me.time_to_resolve = json.time_to_resolve
                     Me.users_id_recipient = json.users_id_recipient
                     Me.itilcategories_id = json.itilcategories_id
-                    Me.is_recursive = Me.is_recursive
+                    Me.is_recursive = json.is_recursive
 
                 ' On any status other than 200 the error is only logged and the object keeps
                 ' its default values, with no exception.

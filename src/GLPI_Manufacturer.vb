@@ -32,7 +32,7 @@ Public Class GLPI_Manufacturer
                     Case Net.HttpStatusCode.OK
                         ' Only id, name and comment are copied; the date fields stay unset.
                         Dim GLPI_Manufacturer_JSON As Object = JsonConvert.DeserializeObject(Of GLPI_Manufacturer)(response.Content.ToString)
-                        id = GLPI_Manufacturer_JSON.id
+                        Me.id = GLPI_Manufacturer_JSON.id
                         name = GLPI_Manufacturer_JSON.name
                         comment = GLPI_Manufacturer_JSON.comment
                     ' Non-OK replies are only logged, so the caller gets an object with id 0 and

@@ -124,7 +124,7 @@ Public Class GLPI_NetworkPort
                 Case Net.HttpStatusCode.OK
                     ' comment, is_deleted, is_dynamic and the date fields are not copied.
                     Dim GLPI_NetworkPort_JSON As Object = JsonConvert.DeserializeObject(Of GLPI_NetworkPort)(response.Content.ToString)
-                    id = GLPI_NetworkPort_JSON.id
+                    Me.id = GLPI_NetworkPort_JSON.id
                     instantiation_type = GLPI_NetworkPort_JSON.instantiation_type
                     items_id = GLPI_NetworkPort_JSON.items_id
                     itemtype = GLPI_NetworkPort_JSON.itemtype

@@ -138,8 +138,8 @@ Public Class GLPI_PendingReason
                 Case HttpStatusCode.OK
 
                     ' The result is held as Object, so the reads below are late-bound and resolved
-                    ' at runtime. A member that GLPI_Ticket lacks throws and ends in the catch.
-                    Dim ticketGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_Ticket)(response.Content.ToString)
+                    ' at runtime.
+                    Dim ticketGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_PendingReason)(response.Content.ToString)
 
                     ' is_recursive and links are not copied and keep their defaults.
                     Me.id = ticketGLPI.id

@@ -134,8 +134,8 @@ Public Class GLPI_PendingReason_Item
                 Case HttpStatusCode.OK
 
                     ' The reads below are late-bound on Object, so each member is looked up at
-                    ' runtime on the GLPI_Ticket result. A missing one throws into the catch.
-                    Dim ticketGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_Ticket)(response.Content.ToString)
+                    ' runtime on the result.
+                    Dim ticketGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_PendingReason_Item)(response.Content.ToString)
 
                     ' links is not copied and stays Nothing.
                     Me.id = ticketGLPI.id

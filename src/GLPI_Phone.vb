@@ -174,7 +174,7 @@ Public Class GLPI_Phone
 
                     ' Only these fields are copied. All others keep their defaults, so a Put_GLPI
                     ' after loading sends just these plus any fields set since.
-                    id = Liste.id
+                    Me.id = Liste.id
                     entities_id = Liste.entities_id
                     name = Liste.name
                     comment = Liste.comment

@@ -146,9 +146,9 @@ Public Class GLPI_PluginFieldsNetworkPortTypeliaison
                 Case System.Net.HttpStatusCode.OK
 
                     ' Declared without a type, so the members read below are resolved at run time
-                    ' against GLPI_NetworkPort.
+                    ' against the result.
                     Dim NetworkPort
-                    NetworkPort = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_NetworkPort)(response.Content.ToString())
+                    NetworkPort = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_PluginFieldsNetworkPortTypeliaison)(response.Content.ToString())
                     Me.id = NetworkPort.id
                     Me.items_id = NetworkPort.items_id
                     Me.itemtype = NetworkPort.itemtype
