@@ -38,7 +38,7 @@ Module Glpi
         Dim q = HttpUtility.ParseQueryString(ctx.Request.Url.Query)
         Dim parties = ctx.Request.Url.AbsolutePath.Substring("/apirest.php".Length).Trim("/"c).Split("/"c)
         If ctx.Request.Headers("App-Token") <> amorce.Value(Of String)("app_token") Then Repondre(ctx, 400, Erreur("ERROR_WRONG_APP_TOKEN_PARAMETER")) : Return
-        If parties(0).ToLowerInvariant() = "initsession" Then
+        If parties(0) = "initSession" Then
             If String.IsNullOrEmpty(q("user_token")) Then Repondre(ctx, 400, Erreur("ERROR_LOGIN_PARAMETERS_MISSING")) : Return
             Dim utilisateur = amorce("utilisateurs").FirstOrDefault(Function(u) u.Value(Of String)("user_token") = q("user_token"))
             If utilisateur Is Nothing Then Repondre(ctx, 401, Erreur("ERROR_GLPI_LOGIN_USER_TOKEN")) : Return
@@ -50,11 +50,12 @@ Module Glpi
         Dim jeton = q("session_token")
         If String.IsNullOrEmpty(jeton) Then Repondre(ctx, 400, Erreur("ERROR_SESSION_TOKEN_MISSING")) : Return
         If Not sessions.ContainsKey(jeton) Then Repondre(ctx, 401, Erreur("ERROR_SESSION_TOKEN_INVALID")) : Return
-        Select Case parties(0).ToLowerInvariant()
-            Case "killsession"
+        ' Les ressources de session gardent leur casse ; seuls les types d'objets l'ignorent.
+        Select Case parties(0)
+            Case "killSession"
                 sessions.Remove(jeton)
                 Repondre(ctx, 200, "true")
-            Case "changeactiveentities"
+            Case "changeActiveEntities"
                 Dim entite = q("entities_id")
                 If entite <> "all" AndAlso Not IsNumeric(entite) Then Repondre(ctx, 400, Erreur("ERROR_BAD_ARRAY")) : Return
                 sessions(jeton)("glpishowallentities") = If(entite = "all", 1, 0)
