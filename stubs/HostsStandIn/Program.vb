@@ -23,6 +23,8 @@ Module Program
                         Kizeo.Traiter(ctx, chemin, dossier)
                     Case chemin.StartsWith("/www/api/endpoint.php")
                         SOPlanning.Traiter(ctx, chemin, dossier)
+                    Case chemin.StartsWith("/apirest.php")
+                        Glpi.Traiter(ctx, dossier)
                     Case Else
                         Repondre(ctx, 404, "{""message"":""inconnu""}")
                 End Select
