@@ -129,7 +129,8 @@ Public Class InstallationTests
 
     <Fact>
     Public Sub J2_Serveur_Injoignable_N_Installe_Rien()
-        ' Personne n'écoute sur le port : la fenêtre affiche les échecs et reste ouverte.
+        ' Personne n'écoute sur le port : le téléchargement raté laisse Newtonsoft.Json.dll vide, la
+        ' vérification de version ne peut plus tourner ; rien n'est installé, la fenêtre reste ouverte.
         Lancer("-g=y")
         Assert.False(programme.WaitForExit(8000))
         Assert.False(File.Exists(installe))
