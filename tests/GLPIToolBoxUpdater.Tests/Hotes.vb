@@ -36,6 +36,21 @@ Public Class HotesStandIn
         l.Stop()
     End Function
 
+    ''' <summary>Attend qu'un serveur écoute sur le port de 127.0.0.1, dix secondes au plus.</summary>
+    Public Shared Sub AttendrePort(port As Integer)
+        Dim limite = Date.Now.AddSeconds(10)
+        Do
+            Try
+                Using c As New TcpClient("127.0.0.1", port)
+                End Using
+                Exit Do
+            Catch ex As SocketException
+                If Date.Now > limite Then Throw
+                Threading.Thread.Sleep(100)
+            End Try
+        Loop
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not processus.HasExited Then processus.Kill()
     End Sub

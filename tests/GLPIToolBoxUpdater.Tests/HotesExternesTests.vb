@@ -68,16 +68,7 @@ Public Class CourrielTests
         SMTP_Host = "127.0.0.1"
         SMTP_Port = port
         SMTP_SSL = False
-        ' Attend que le serveur écoute.
-        For essai = 1 To 100
-            Try
-                Using c As New Net.Sockets.TcpClient("127.0.0.1", port)
-                End Using
-                Exit For
-            Catch ex As Net.Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        HotesStandIn.AttendrePort(port)
     End Sub
 
     <Fact>

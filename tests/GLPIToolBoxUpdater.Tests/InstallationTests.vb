@@ -1,9 +1,7 @@
 Imports System.IO
 Imports System.IO.Compression
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Reflection.Emit
-Imports System.Threading
 
 ' J2, J3, J4 : le programme construit, lancé comme par ses utilisateurs (mono GLPIToolBoxUpdater.exe -g=y
 ' sous Xvfb), son adresse de mise à jour pointée par son .config sur python3 -m http.server de Debian.
@@ -67,17 +65,7 @@ Public Class InstallationTests
                                                End SyncLock
                                            End Sub
         http.BeginErrorReadLine()
-        Dim limite = Date.Now.AddSeconds(10)
-        Do
-            Try
-                Using c As New TcpClient("127.0.0.1", port)
-                End Using
-                Exit Do
-            Catch ex As SocketException
-                If Date.Now > limite Then Throw
-                Thread.Sleep(100)
-            End Try
-        Loop
+        HotesStandIn.AttendrePort(port)
     End Sub
 
     ''' <summary>Lance mono GLPIToolBoxUpdater.exe comme un utilisateur, profil et bureau dans le dossier temporaire.</summary>
