@@ -106,6 +106,7 @@ Public Class GLPI_PeripheralModel
             Select Case Retour_du_post.StatusCode
                 Case Net.HttpStatusCode.Created
                     Dim jsonObject As JObject = JObject.Parse(Retour_du_post.Content)
+                    Me.id = Val(jsonObject.GetValue("id").ToString)
                     ' Success returns the new id with an "ID" prefix, e.g. "ID42". Callers tell it
                     ' apart from the error texts below by that prefix.
                     Return "ID" & jsonObject.GetValue("id").ToString

@@ -57,7 +57,7 @@ Partial Class IU_main
         Me.LB_version.Name = "LB_version"
         Me.LB_version.Size = New System.Drawing.Size(353, 24)
         Me.LB_version.TabIndex = 68
-        Me.LB_version.Tag = "citation"
+        Me.LB_version.Tag = "Citation"
         Me.LB_version.Text = "version"
         Me.LB_version.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '

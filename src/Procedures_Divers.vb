@@ -312,9 +312,11 @@ Module Procedures_Divers
         '-----------------------------------
         Dim image_stream_logo As MemoryStream = New MemoryStream()
         ' The bitmap resource is written as PNG into memory so PDFsharp can load it as an XImage.
-        ' It is placed 5 pt from the left and 4 pt from the top at its own size.
+        ' It is placed 5 pt from the left and 4 pt from the top at its size at 96 dpi (pixels x
+        ' 72 / 96 pt), since the PNG may carry no resolution and PDFsharp would then take 72 dpi.
         My.Resources.MELBEDEX_ZALLAREL_QR.Save(image_stream_logo, Imaging.ImageFormat.Png)
-        gfx.DrawImage(XImage.FromStream(image_stream_logo), New XPoint(5, 4))
+        Dim image_logo As XImage = XImage.FromStream(image_stream_logo)
+        gfx.DrawImage(image_logo, 5, 4, image_logo.PixelWidth * 72 / 96, image_logo.PixelHeight * 72 / 96)
 
 
         '--------------------------------------
@@ -324,7 +326,8 @@ Module Procedures_Divers
         QR_code.Save(image_stream_QR, Imaging.ImageFormat.Png)
         ' The QR bitmap is 70 pixels square. Width minus 55 puts its left edge about 126 pt in,
         ' leaving 55 pt, which holds the 52.5 pt that 70 pixels take at 96 dpi.
-        gfx.DrawImage(XImage.FromStream(image_stream_QR), New XPoint(page.Width.Point - 55, 1))
+        Dim image_QR As XImage = XImage.FromStream(image_stream_QR)
+        gfx.DrawImage(image_QR, page.Width.Point - 55, 1, image_QR.PixelWidth * 72 / 96, image_QR.PixelHeight * 72 / 96)
 
         '------------------------------------
         '-------Ajout du texte

@@ -21,6 +21,12 @@ Public Class DocumentsTests
         Assert.Equal(19, page.Height.Millimeter, 1)
         Dim contenu = System.Text.Encoding.ASCII.GetString(page.Contents.CreateSingleContent().Stream.UnfilteredValue)
         Assert.Contains("(INV000123)", contenu)
+        ' Le logo et le QR code sont dessinés à leur taille à 96 dpi et dans la page : les 70 pixels du QR code font 52,5 pt.
+        Dim images = Text.RegularExpressions.Regex.Matches(contenu, "q ([\d.]+) 0 0 ([\d.]+) ([\d.-]+) ([\d.-]+) cm /I\d+ Do Q").Cast(Of Text.RegularExpressions.Match)().
+            Select(Function(m) Enumerable.Range(1, 4).Select(Function(i) Double.Parse(m.Groups(i).Value, Globalization.CultureInfo.InvariantCulture)).ToArray()).ToList()
+        Assert.Equal(2, images.Count)
+        Assert.Equal({52.5, 52.5}, images(1).Take(2))
+        Assert.All(images, Sub(i) Assert.True(i(2) >= 0 AndAlso i(3) >= 0 AndAlso i(2) + i(0) <= page.Width.Point AndAlso i(3) + i(1) <= page.Height.Point))
         Dim police = page.Resources.Elements.GetDictionary("/Font").Elements.Values.Cast(Of PdfSharp.Pdf.Advanced.PdfReference)().Single().Value
         Assert.EndsWith("+Roboto,Bold", CType(police, PdfDictionary).Elements.GetName("/BaseFont"))
         Assert.True(CType(police, PdfDictionary).Elements.GetDictionary("/FontDescriptor").Elements.ContainsKey("/FontFile2"))

@@ -13,6 +13,7 @@ Public Class FenetreTests
             Assert.NotNull(f.PB_logo.Image)
             Assert.NotNull(f.BT_close.Image)
             Assert.Equal(Texte_Police_Titre1, f.Label1.Font)
+            Assert.Equal(Texte_Police_Citation, f.LB_version.Font)
             Assert.Equal(Color.White, f.BackColor)
             Assert.Equal(8, f.BT_installer.Button_BorderRadius)
             Assert.Equal(f.Size, f.MaximumSize)

@@ -57,6 +57,9 @@ Public Class GlpiTests
         Assert.Equal("Affectation accueil", New GLPI_Rule(regle.id).name)
         regle.Delete_GLPI()
         Assert.Equal(0, New GLPI_Rule(regle.id).id)
+        Dim modele As New GLPI_PeripheralModel With {.name = "Caméra J8"}
+        retour = modele.Post_GLPI()
+        Assert.Equal("ID" & modele.id, retour)
         GLPI_API_SESSION_TOKEN = "jeton-perime"
         Assert.Equal("Accès non autorisé", New GLPI_Rule With {.name = "Refusée"}.Post_GLPI())
     End Sub

@@ -3,7 +3,7 @@ Imports System.Security.Cryptography
 Imports System.Data
 Imports ZXing
 
-' J17 à J21 : QR codes et images, fichiers d'agenda, RSA, fonctions de texte et de table, portes et arbre.
+' J17 à J21, J23 : QR codes et images, fichiers d'agenda, RSA, fonctions de texte et de table, portes et arbre, ouverture d'un programme.
 Public Class OutilsTests
 
     <Fact>
@@ -169,6 +169,23 @@ Public Class OutilsTests
         Assert.Same(Texte_Police_IU, porte2.NodeFont)
         Assert.Equal("lb_in", porte2.Nodes("lecteur").Tag)
         Assert.Equal(0, copie.Nodes("vide").Nodes.Count)
+    End Sub
+
+    <Fact>
+    Public Sub J23_P_Ouvrir_ExeRepFile_Demarre_Un_Programme()
+        Dim script = Path.Combine(Path.GetTempPath(), "ouvrir_j23.sh")
+        Dim marque = script & ".fait"
+        File.Delete(marque)
+        File.WriteAllText(script, "#!/bin/sh" & vbLf & "touch '" & marque & "'" & vbLf)
+        Process.Start("chmod", "+x " & script).WaitForExit()
+        P_Ouvrir_ExeRepFile(script)
+        Dim fin = Date.Now.AddSeconds(10)
+        While Not File.Exists(marque) AndAlso Date.Now < fin
+            Threading.Thread.Sleep(50)
+        End While
+        Assert.True(File.Exists(marque))
+        File.Delete(marque)
+        File.Delete(script)
     End Sub
 
 End Class
