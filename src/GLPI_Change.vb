@@ -145,11 +145,10 @@ Public Class GLPI_Change
             response = client.Execute(request)
 
             Select Case response.StatusCode
-                ' Any status other than 200 is only logged. Nothing is returned or thrown, so
-                ' the caller cannot tell that the update failed.
                 Case HttpStatusCode.OK
                 Case Else
                     Ecriture_Log($"{MethodBase.GetCurrentMethod().Name}", response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
 
         Catch ex As Exception

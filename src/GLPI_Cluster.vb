@@ -106,12 +106,11 @@ Public Class GLPI_Cluster
         Try
             response = client.Execute(request)
 
-            ' Only 200 is silent. Every other status is only logged, so the caller gets no error
-            ' value.
             Select Case response.StatusCode
                 Case HttpStatusCode.OK
                 Case Else
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Erreur ID" & Me.id)

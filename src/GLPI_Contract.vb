@@ -100,7 +100,7 @@ Public Class GLPI_Contract
     ''' </summary>
     Public Sub Put_GLPI()
         ' Needs id set by a load or by Post_GLPI; with id 0 the URL ends in /contract/0. A non-OK
-        ' reply is only logged, so the caller gets no sign that the update was refused.
+        ' reply is logged and raised as ArgumentException.
         Dim client As RestSharp.RestClient
         Dim request As RestSharp.RestRequest
         Dim Reponse As RestSharp.IRestResponse = Nothing
@@ -128,6 +128,7 @@ Public Class GLPI_Contract
                 Case Net.HttpStatusCode.OK
                 Case Else
                     Log.Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod.Name, Reponse.Content.ToString)
+                    Throw New Exception(Reponse.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log($"{MyClass.ToString} {System.Reflection.MethodInfo.GetCurrentMethod.Name}", $"Erreur ID{id}")

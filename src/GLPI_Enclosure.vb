@@ -124,13 +124,12 @@ Public Class GLPI_Enclosure
             response = client.Execute(request)
             Select Case response.StatusCode
                 Case HttpStatusCode.OK '200
-                ' Any non-200 status is only logged. The sub returns normally whether or not the
-                ' update succeeded.
                 Case Else
                     'BadRequest - 400 le serveur n'a pas compris la requête car la syntaxe est incorrecte.
                     'Unauthorized - 401 authentification est requise mais a échoué.
                     '404 Not Found - non trouvé
                     Log.Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod.Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodInfo.GetCurrentMethod.Name, "Erreur ID" & id)

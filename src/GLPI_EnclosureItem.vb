@@ -129,11 +129,10 @@ Public Class GLPI_EnclosureItem
         Try
             SearchResult = client.Execute(request)
             Select Case SearchResult.StatusCode
-                ' Non-OK answers are only logged, and nothing tells the caller that the update
-                ' failed.
                 Case Net.HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Throw New Exception(SearchResult.StatusCode.ToString)
 
             End Select
         Catch ex As Exception
@@ -158,6 +157,7 @@ Public Class GLPI_EnclosureItem
                 Case Net.HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Throw New Exception(SearchResult.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

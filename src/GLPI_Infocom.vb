@@ -131,11 +131,10 @@ Public Class GLPI_Infocom
             Select Case response.StatusCode
 
                 Case System.Net.HttpStatusCode.OK
-                    ' Only OK counts as success. Any other status is logged and the sub returns
-                    ' normally, so the caller cannot see the failure.
                     Exit Select
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString())
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(ToString() & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

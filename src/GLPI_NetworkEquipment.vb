@@ -144,12 +144,11 @@ Public Class GLPI_NetworkEquipment
 
             'Traitement des erreurs HTTP
             Select Case response.StatusCode
-                ' Any other status is only logged. The method returns normally, so the caller gets
-                ' no failure signal from it.
                 Case System.Net.HttpStatusCode.OK 'Code 200 : OK
                 'all is OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString())
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(MyBase.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

@@ -91,10 +91,9 @@ Public Class GLPI_NetworkPort
             response = client.Execute(request)
             Select Case response.StatusCode
                 Case Net.HttpStatusCode.OK
-                ' Non-OK replies are logged but not raised, so the caller cannot tell a failed
-                ' update from a good one.
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
 
         Catch ex As Exception

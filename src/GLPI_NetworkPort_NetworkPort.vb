@@ -72,8 +72,8 @@ Public Class GLPI_NetworkPort_NetworkPort
         Return Retour
     End Function
     ''' <summary>
-    ''' Updates the record at Me.id, so id must be set first. Answers other than 200 are only
-    ''' logged, and the caller gets no signal.
+    ''' Updates the record at Me.id, so id must be set first. Answers other than 200 are logged
+    ''' and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         Dim _Client As New RestClient(GLPI_API_URL & "/NetworkPort_NetworkPort/" & Me.id.ToString)
@@ -106,6 +106,7 @@ Public Class GLPI_NetworkPort_NetworkPort
 
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, _Response.Content.ToString)
+                    Throw New Exception(_Response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

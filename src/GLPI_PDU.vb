@@ -273,7 +273,7 @@ Public Class GLPI_PDU
     ''' <summary>
     ''' Updates the record whose number is in id, so id must come from Post_GLPI or a loading
     ''' constructor. With the same settings as Post_GLPI, fields at 0 or Nothing are not sent. A
-    ''' non-200 answer is only logged, and the caller sees nothing unless an exception is thrown.
+    ''' non-200 answer is logged and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         Dim client As New RestSharp.RestClient(GLPI_API_URL & "/" & "PDU" & "/" & id.ToString)
@@ -297,6 +297,7 @@ Public Class GLPI_PDU
                     ' 200 OK
                 Case Else
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, Retour.Content.ToString)
+                    Throw New Exception(Retour.StatusCode.ToString)
             End Select
         Catch Ex As Exception
             Log.Ecriture_Log(ToString() & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

@@ -76,8 +76,8 @@ Public Class GLPI_PendingReason
     End Function
 
     ''' <summary>
-    ''' Updates the record at /PendingReason/{id}. Nothing is returned and a non-200 reply is only
-    ''' logged, so a failed update shows only in the log or as an exception.
+    ''' Updates the record at /PendingReason/{id}. A non-200 reply is logged and raised as
+    ''' ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         'Déclaration des Rest
@@ -105,6 +105,7 @@ Public Class GLPI_PendingReason
                 Case HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, REPONSE_REST.Content.ToString)
+                    Throw New Exception(REPONSE_REST.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

@@ -74,7 +74,7 @@ Public Class GLPI_PendingReason_Item
 
     ''' <summary>
     ''' Needs an id from Post_GLPI or from a load; with id 0 the URL ends in "/0". A non-200 reply
-    ''' is logged but not raised.
+    ''' is logged and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         'Déclaration des Rest
@@ -102,6 +102,7 @@ Public Class GLPI_PendingReason_Item
                 Case HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, REPONSE_REST.Content.ToString)
+                    Throw New Exception(REPONSE_REST.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

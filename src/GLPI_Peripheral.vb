@@ -114,10 +114,11 @@ Public Class GLPI_Peripheral
             'Execution de la requete
             InterfaceRest = client.Execute(request)
             Select Case InterfaceRest.StatusCode
-                ' OK needs no action. Any other status is only logged, and the caller is not told.
+                ' OK needs no action. Any other status is logged and raised.
                 Case Net.HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, InterfaceRest.Content.ToString)
+                    Throw New Exception(InterfaceRest.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(ToString() + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

@@ -125,10 +125,9 @@ Public Class GLPI_Phone
             Select Case statusCode
                 Case Net.HttpStatusCode.OK
 
-                ' A non-OK answer is only logged. The caller gets no exception and no return
-                ' value, so the failure is silent.
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
 
             End Select
         Catch ex As Exception

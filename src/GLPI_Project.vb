@@ -132,9 +132,9 @@ Public Class GLPI_Project
 
             Select Case Reponse.StatusCode
                 Case HttpStatusCode.OK
-                ' A status other than OK is only logged; the status alone raises no exception.
                 Case Else
                     Ecriture_Log(MethodInfo.GetCurrentMethod().Name, Reponse.Content.ToString)
+                    Throw New Exception(Reponse.StatusCode.ToString)
             End Select
         Catch ex As Exception
             'Log de l'erreur

@@ -353,8 +353,8 @@ Public Class GLPI_ProjectTask
     End Function
 
     ''' <summary>
-    ''' Updates the task whose number is in id, so id must already be set. Nothing is returned: a
-    ''' status other than 200 is only logged, and the caller cannot tell the update failed.
+    ''' Updates the task whose number is in id, so id must already be set. A status other than
+    ''' 200 is logged and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         Dim client = New RestClient(GLPI_API_URL & "/ProjectTask/" & id.ToString)
@@ -383,6 +383,7 @@ Public Class GLPI_ProjectTask
                 'Modif OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
 
             End Select
 

@@ -112,7 +112,7 @@ Public Class GLPI_ProjectTaskTeam
     End Function
 
     ''' <summary>
-    ''' Needs id set first. Nothing is returned, and a status other than 200 is only logged.
+    ''' Needs id set first. A status other than 200 is logged and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         Dim client = New RestClient(GLPI_API_URL & "/ProjectTaskTeam/" & id.ToString)
@@ -140,6 +140,7 @@ Public Class GLPI_ProjectTaskTeam
                 'Modif OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
 
             End Select
 

@@ -76,11 +76,10 @@ Public Class GLPI_ProjectTeam
         Try
             response = client.Execute(request)
             Select Case response.StatusCode
-                ' Only 200 OK is success. Any other status just logs the response body, and the
-                ' caller gets no result or exception to detect it.
                 Case HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             ' Exceptions are logged with the current id and rethrown as ArgumentException. The

@@ -126,11 +126,10 @@ Public Class GLPI_Rack
         Try
             Response = Client.Execute(Request)
             Select Case Response.StatusCode
-                ' Only OK counts as success. Any other status is logged and the method returns
-                ' normally, so callers cannot tell the update failed.
                 Case Net.HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, Response.Content.ToString)
+                    Throw New Exception(Response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)

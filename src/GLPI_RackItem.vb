@@ -105,14 +105,13 @@ Public Class GLPI_RackItem
         Try
             GLPI_API_Response_Body = GLPI_API_Rest_Client.Execute(GLPI_API_Rest_Request)
 
-            ' Any status other than 200 is only logged. The method still returns normally, so
-            ' the caller gets no signal that the change was refused.
             Select Case GLPI_API_Response_Body.StatusCode
                 Case Net.HttpStatusCode.OK
                     'Retour Statut 200 - Modification de ressource OK
                 Case Else
                     'Statut Autre que 200 - KO
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, GLPI_API_Response_Body.Content.ToString)
+                    Throw New Exception(GLPI_API_Response_Body.StatusCode.ToString)
             End Select
         Catch ex As Exception
             'Erreur avec la commande REST - Affichage d'un Log pour information puis levée d'une exception
@@ -142,13 +141,13 @@ Public Class GLPI_RackItem
         Try
             GLPI_API_Response_Body = GLPI_API_Rest_Client.Execute(GLPI_API_Rest_Request)
 
-            ' As in Put_GLPI, a refused delete is only logged and the method returns normally.
             Select Case GLPI_API_Response_Body.StatusCode
                 Case Net.HttpStatusCode.OK
                     'Retour Statut 200 - Suppression de ressource OK
                 Case Else
                     'Statut Autre que 200 - KO
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, GLPI_API_Response_Body.Content.ToString)
+                    Throw New Exception(GLPI_API_Response_Body.StatusCode.ToString)
             End Select
         Catch ex As Exception
             'Erreur avec la commande REST - Affichage d'un Log pour information puis levée d'une exception

@@ -100,7 +100,7 @@ Public Class GLPI_Rule
     ''' <summary>
     ''' Updates the record at the current id, so id must already come from Post_GLPI or
     ''' New(Identifiant). It always uses the global session token. Only 200 counts as success; other
-    ''' statuses are logged, not raised.
+    ''' statuses are logged and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         Dim client As New RestClient(Variable_GLPI.GLPI_API_URL + "/rule/" + id.ToString)
@@ -128,6 +128,7 @@ Public Class GLPI_Rule
                 Case Else
                     'gestion du debogage
                     Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             'gestion du debogage
@@ -138,8 +139,8 @@ Public Class GLPI_Rule
     End Sub
 
     ''' <summary>
-    ''' Deletes the record at the current id. Non-200 statuses are logged and not reported to the
-    ''' caller.
+    ''' Deletes the record at the current id. Non-200 statuses are logged and raised as
+    ''' ArgumentException.
     ''' </summary>
     Public Sub Delete_GLPI()
         Dim client As New RestClient(Variable_GLPI.GLPI_API_URL + "/rule/" + id.ToString)
@@ -158,6 +159,7 @@ Public Class GLPI_Rule
                 Case Else
                     'gestion du debogage
                     Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             'gestion du debogage

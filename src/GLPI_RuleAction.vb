@@ -81,8 +81,8 @@ Public Class GLPI_RuleAction
     End Function
 
     ''' <summary>
-    ''' Updates the record whose id is in Me.id. It does not report the outcome to the caller: only
-    ''' exceptions reach them.
+    ''' Updates the record whose id is in Me.id. A status other than 200 is logged and raised as
+    ''' ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
 
@@ -107,11 +107,10 @@ Public Class GLPI_RuleAction
         Try
             response_API = client_API.Execute(request_API)
             Select Case response_API.StatusCode
-                ' Any status other than 200 is logged and then ignored, so a rejected update looks
-                ' like success to the caller.
                 Case System.Net.HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response_API.Content.ToString())
+                    Throw New Exception(response_API.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)

@@ -82,7 +82,7 @@ Public Class GLPI_RuleCriteria
 
     ''' <summary>
     ''' Updates the criterion at the current id, which must already be set. It always uses the
-    ''' global session token. Non-200 statuses are logged, not raised.
+    ''' global session token. Non-200 statuses are logged and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         Dim client As New RestClient(Variable_GLPI.GLPI_API_URL + "/rulecriteria/" + id.ToString)
@@ -110,6 +110,7 @@ Public Class GLPI_RuleCriteria
                 Case Else
                     'gestion du debogage
                     Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             'gestion du debogage

@@ -129,8 +129,8 @@ Public Class GLPI_Ticket
         End Try
     End Function
     ''' <summary>
-    ''' Sends the set fields to the ticket at id, so id must be set first. Failures are only logged
-    ''' and are not reported to the caller.
+    ''' Sends the set fields to the ticket at id, so id must be set first. Failures are logged and
+    ''' raised as ArgumentException.
     ''' </summary>
     Sub Put_GLPI()
         Dim client As New RestClient(GLPI_API_URL + "/Ticket/" + id.ToString())
@@ -156,6 +156,7 @@ Public Class GLPI_Ticket
 
                 Case Else
                     Ecriture_Log(MethodBase.GetCurrentMethod.Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(ToString + " " + MethodBase.GetCurrentMethod.Name, "Erreur ID" + CStr(id))

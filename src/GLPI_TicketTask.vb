@@ -114,9 +114,9 @@ Public Class GLPI_TicketTask
             Select Case Response.StatusCode
                 ' OK means the update went through; nothing further to do.
                 Case Net.HttpStatusCode.OK
-                ' Any other status is only logged; the caller gets no failure signal.
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, Response.Content.ToString())
+                    Throw New Exception(Response.StatusCode.ToString)
             End Select
 
         Catch ex As Exception

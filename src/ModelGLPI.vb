@@ -110,7 +110,7 @@ Public Class GLPI_Computer
 
     ''' <summary>
     ''' Sends an update to /Computer/{id}, so id must already be set by a load or a Post_GLPI. A
-    ''' non-200 reply is only logged; nothing is thrown or returned.
+    ''' non-200 reply is logged and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
 
@@ -137,6 +137,7 @@ Public Class GLPI_Computer
                 Case HttpStatusCode.OK
                 Case Else
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, responseREST.Content.ToString())
+                    Throw New Exception(responseREST.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Log.Ecriture_Log(Me.ToString() & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)

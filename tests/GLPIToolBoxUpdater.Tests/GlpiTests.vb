@@ -57,6 +57,8 @@ Public Class GlpiTests
         Assert.Equal("Affectation accueil", New GLPI_Rule(regle.id).name)
         regle.Delete_GLPI()
         Assert.Equal(0, New GLPI_Rule(regle.id).id)
+        ' Une modification refusée (404, id inconnu) remonte à l'appelant.
+        Assert.Throws(Of ArgumentException)(Sub() regle.Put_GLPI())
         Dim modele As New GLPI_PeripheralModel With {.name = "Caméra J8"}
         retour = modele.Post_GLPI()
         Assert.Equal("ID" & modele.id, retour)
