@@ -53,9 +53,9 @@ Public Class GLPI_Calendar
         Catch ex As Exception
             ' Transport and parse errors are logged and raised again as ArgumentException, with
             ' the detail shown only in debug mode.
-            Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
-            Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
+            Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
         End Try
 
     End Sub

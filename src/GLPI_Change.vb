@@ -172,8 +172,6 @@ Public Class GLPI_Change
     ''' <param name="Id">ID du changement à interroger dans GLPI</param>
     Sub New(Id As Integer)
 
-        ' Me.id is set only from the reply, so it stays 0 in the error text below if the
-        ' request fails.
         Dim client As RestClient = New RestClient(GLPI_API_URL & "/Change/" & Id)
         Dim request As RestRequest = New RestRequest(Method.GET)
         request.AddHeader("Accept", "application/json")
@@ -215,9 +213,9 @@ Public Class GLPI_Change
             End Select
 
         Catch ex As Exception
-            Ecriture_Log($"{ToString()} {MethodBase.GetCurrentMethod().Name}", $"Erreur ID{Me.id}")
+            Ecriture_Log($"{ToString()} {MethodBase.GetCurrentMethod().Name}", $"Erreur ID{Id}")
             If My.Settings.DEBUG_Appli Then Ecriture_Log($"{ToString()} {MethodBase.GetCurrentMethod().Name}", ex.Message)
-            Throw New ArgumentException($"{ToString()} {MethodBase.GetCurrentMethod().Name} - Erreur ID{Me.id}{IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, "")}")
+            Throw New ArgumentException($"{ToString()} {MethodBase.GetCurrentMethod().Name} - Erreur ID{Id}{IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, "")}")
         End Try
     End Sub
 

@@ -12,9 +12,13 @@ Public Class GLPI_Cluster
     Public Property name As String
     Public Property uuid As String
     Public Property version As String
-    Public Property users_id_tech As Integer
-    Public Property groups_id_tech As Integer
-    Public Property is_deleted As Integer
+    ''' <summary>
+    ''' users_id_tech, groups_id_tech and is_deleted: Nullable, so Nothing is the value the
+    ''' serializer leaves out. Unlike the Integer fields, a 0 here is sent.
+    ''' </summary>
+    Public Property users_id_tech As Integer?
+    Public Property groups_id_tech As Integer?
+    Public Property is_deleted As Integer?
     Public Property states_id As Integer
     Public Property comment As String
     Public Property clustertypes_id As Integer
@@ -45,8 +49,8 @@ Public Class GLPI_Cluster
         ' top-level object.
         inp.input = Me
 
-        ' Null strings and zero integers are left out of the body, so id 0 is never sent on
-        ' create. It also means no field can be set to 0 this way.
+        ' Null values and zero integers are left out of the body, so id 0 is never sent on
+        ' create. users_id_tech, groups_id_tech and is_deleted are nullable, so their 0 is sent.
         Dim jsetting As New JsonSerializerSettings
         jsetting.NullValueHandling = NullValueHandling.Ignore
         jsetting.DefaultValueHandling = DefaultValueHandling.Ignore
@@ -150,12 +154,15 @@ Public Class GLPI_Cluster
                     ' Late-bound through Object, so the member reads below rely on Option Strict
                     ' being off.
                     Dim jsonResponse As Object = JsonConvert.DeserializeObject(Of GLPI_Cluster)(response.Content.ToString)
-                    ' Only these five fields are copied. Every other property keeps its default.
+                    ' Only these fields are copied. Every other property keeps its default.
                     Me.id = jsonResponse.id
                     Me.name = jsonResponse.name
                     Me.clustertypes_id = jsonResponse.clustertypes_id
                     Me.comment = jsonResponse.comment
                     Me.entities_id = jsonResponse.entities_id
+                    Me.users_id_tech = jsonResponse.users_id_tech
+                    Me.groups_id_tech = jsonResponse.groups_id_tech
+                    Me.is_deleted = jsonResponse.is_deleted
                 ' Non-200 answers are only logged. The object then keeps id 0 and a Nothing name,
                 ' and callers must check for that.
                 Case HttpStatusCode.BadRequest 'Erreur dans les paramètres
@@ -166,9 +173,9 @@ Public Class GLPI_Cluster
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
             End Select
         Catch ex As Exception
-            Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Erreur ID" & Me.id)
+            Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
-            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name & " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name & " - Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
         End Try
     End Sub
 

@@ -133,6 +133,9 @@ Public Class GLPI_Entity
                     Me.entities_id = TmpClass.entities_id
                     Me.completename = TmpClass.completename
                     Me.comment = TmpClass.comment
+                    Me.level = TmpClass.level
+                    Me.sons_cache = TmpClass.sons_cache
+                    Me.ancestors_cache = TmpClass.ancestors_cache
                     Me.address = TmpClass.address
                     Me.postcode = TmpClass.postcode
                     Me.town = TmpClass.town
@@ -146,6 +149,65 @@ Public Class GLPI_Entity
                     Me.admin_email_name = TmpClass.admin_email_name
                     Me.admin_reply = TmpClass.admin_reply
                     Me.admin_reply_name = TmpClass.admin_reply_name
+                    Me.notification_subject_tag = TmpClass.notification_subject_tag
+                    Me.ldap_dn = TmpClass.ldap_dn
+                    Me.tag = TmpClass.tag
+                    Me.authldaps_id = TmpClass.authldaps_id
+                    Me.mail_domain = TmpClass.mail_domain
+                    Me.entity_ldapfilter = TmpClass.entity_ldapfilter
+                    Me.mailing_signature = TmpClass.mailing_signature
+                    Me.cartridges_alert_repeat = TmpClass.cartridges_alert_repeat
+                    Me.consumables_alert_repeat = TmpClass.consumables_alert_repeat
+                    Me.use_licenses_alert = TmpClass.use_licenses_alert
+                    Me.send_licenses_alert_before_delay = TmpClass.send_licenses_alert_before_delay
+                    Me.use_certificates_alert = TmpClass.use_certificates_alert
+                    Me.send_certificates_alert_before_delay = TmpClass.send_certificates_alert_before_delay
+                    Me.use_contracts_alert = TmpClass.use_contracts_alert
+                    Me.send_contracts_alert_before_delay = TmpClass.send_contracts_alert_before_delay
+                    Me.use_infocoms_alert = TmpClass.use_infocoms_alert
+                    Me.send_infocoms_alert_before_delay = TmpClass.send_infocoms_alert_before_delay
+                    Me.use_reservations_alert = TmpClass.use_reservations_alert
+                    Me.use_domains_alert = TmpClass.use_domains_alert
+                    Me.send_domains_alert_close_expiries_delay = TmpClass.send_domains_alert_close_expiries_delay
+                    Me.send_domains_alert_expired_delay = TmpClass.send_domains_alert_expired_delay
+                    Me.autoclose_delay = TmpClass.autoclose_delay
+                    Me.autopurge_delay = TmpClass.autopurge_delay
+                    Me.notclosed_delay = TmpClass.notclosed_delay
+                    Me.calendars_id = TmpClass.calendars_id
+                    Me.auto_assign_mode = TmpClass.auto_assign_mode
+                    Me.tickettype = TmpClass.tickettype
+                    Me.max_closedate = TmpClass.max_closedate
+                    Me.inquest_config = TmpClass.inquest_config
+                    Me.inquest_rate = TmpClass.inquest_rate
+                    Me.inquest_delay = TmpClass.inquest_delay
+                    Me.inquest_URL = TmpClass.inquest_URL
+                    Me.autofill_warranty_date = TmpClass.autofill_warranty_date
+                    Me.autofill_use_date = TmpClass.autofill_use_date
+                    Me.autofill_buy_date = TmpClass.autofill_buy_date
+                    Me.autofill_delivery_date = TmpClass.autofill_delivery_date
+                    Me.autofill_order_date = TmpClass.autofill_order_date
+                    Me.tickettemplates_id = TmpClass.tickettemplates_id
+                    Me.changetemplates_id = TmpClass.changetemplates_id
+                    Me.problemtemplates_id = TmpClass.problemtemplates_id
+                    Me.entities_id_software = TmpClass.entities_id_software
+                    Me.default_contract_alert = TmpClass.default_contract_alert
+                    Me.default_infocom_alert = TmpClass.default_infocom_alert
+                    Me.default_cartridges_alarm_threshold = TmpClass.default_cartridges_alarm_threshold
+                    Me.default_consumables_alarm_threshold = TmpClass.default_consumables_alarm_threshold
+                    Me.delay_send_emails = TmpClass.delay_send_emails
+                    Me.is_notif_enable_default = TmpClass.is_notif_enable_default
+                    Me.inquest_duration = TmpClass.inquest_duration
+                    Me.date_mod = TmpClass.date_mod
+                    Me.date_creation = TmpClass.date_creation
+                    Me.autofill_decommission_date = TmpClass.autofill_decommission_date
+                    Me.suppliers_as_private = TmpClass.suppliers_as_private
+                    Me.anonymize_support_agents = TmpClass.anonymize_support_agents
+                    Me.enable_custom_css = TmpClass.enable_custom_css
+                    Me.custom_css_code = TmpClass.custom_css_code
+                    Me.latitude = TmpClass.latitude
+                    Me.longitude = TmpClass.longitude
+                    Me.altitude = TmpClass.altitude
+                    Me.links = TmpClass.links
                 ' Both rejected requests return without filling the object, so the caller can go
                 ' on to the next entity.
                 Case HttpStatusCode.BadRequest
@@ -161,12 +223,11 @@ Public Class GLPI_Entity
             End Select
         Catch ex As Exception
             'Write Log and raise up an exception
-            Call Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Call Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & EntityId)
             If My.Settings.DEBUG_Appli Then Call Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             ' The original exception is not kept as the inner exception, and its message appears
-            ' only in debug mode. If the failure came before the reply was read, the text ends in
-            ' "Erreur ID0".
-            Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
+            ' only in debug mode.
+            Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & EntityId & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
         End Try
     End Sub
 End Class

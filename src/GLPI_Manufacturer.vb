@@ -48,7 +48,7 @@ Public Class GLPI_Manufacturer
             Catch ex As Exception
                 ' Request or parsing failures are logged and rethrown as ArgumentException;
                 ' ex.Message is added only when DEBUG_Appli is on.
-                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Id)
                 If My.Settings.DEBUG_Appli Then
                     Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
                 End If

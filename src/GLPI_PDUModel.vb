@@ -61,15 +61,13 @@ Public Class GLPI_PDUModel
                     Ecriture_Log(Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
             End Select
         Catch ex As Exception
-            ' Me.id is the property, not the Id parameter. It is still 0 unless the OK branch
-            ' already set it.
-            Ecriture_Log(Me.ToString & " " & Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Ecriture_Log(Me.ToString & " " & Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then
                 Ecriture_Log(Me.ToString & " " & Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
             ' Every exception becomes an ArgumentException; the inner message appears only when
             ' DEBUG_Appli is on.
-            Throw New ArgumentException(Me.ToString & " " & Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString & " " & Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
         End Try
     End Sub
 

@@ -181,7 +181,7 @@ Public Class GLPI_Phone
                     serial = Liste.serial
                     otherserial = Liste.otherserial
                     phonetypes_id = Liste.phonetypes_id
-                    phonemodels_id = Int(Val(Liste.phonemodels_id))
+                    phonemodels_id = Liste.phonemodels_id
                     manufacturers_id = Liste.manufacturers_id
 
 
@@ -200,7 +200,6 @@ Public Class GLPI_Phone
             If My.Settings.DEBUG_Appli Then
                 Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
             End If
-            ' If the failure happens before id is set, the message reports "Erreur ID0".
             Throw New System.ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name & " - Erreur ID" & id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
 
         End Try
@@ -264,7 +263,7 @@ Public Class GLPI_Phone
                     serial = Liste.serial
                     otherserial = Liste.otherserial
                     phonetypes_id = Liste.phonetypes_id
-                    phonemodels_id = Int(Val(Liste.phonemodels_id))
+                    phonemodels_id = Liste.phonemodels_id
                     manufacturers_id = Liste.manufacturers_id
 
 

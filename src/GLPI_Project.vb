@@ -194,10 +194,10 @@ Public Class GLPI_Project
             End Select
         Catch ex As Exception
             'Log de l'erreur
-            Ecriture_Log(Me.ToString & " " & MethodInfo.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Ecriture_Log(Me.ToString & " " & MethodInfo.GetCurrentMethod().Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then Ecriture_Log(Me.ToString & " " & MethodInfo.GetCurrentMethod().Name, ex.Message)
             'Remontée de l'erreur
-            Throw New ArgumentException(Me.ToString & " " & MethodInfo.GetCurrentMethod().Name & " - " & "Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString & " " & MethodInfo.GetCurrentMethod().Name & " - " & "Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
         End Try
     End Sub
 

@@ -11,10 +11,14 @@ Public Class GLPI_RackItem
     Public Property itemtype As String
     Public Property items_id As Integer
     Public Property position As Integer
-    Public Property orientation As Integer
+    ''' <summary>
+    ''' orientation, hpos and is_reserved: Nullable, so Nothing is the value the serializer leaves
+    ''' out. Unlike the Integer fields, a 0 here is sent.
+    ''' </summary>
+    Public Property orientation As Integer?
     Public Property bgcolor As String
-    Public Property hpos As Integer
-    Public Property is_reserved As Integer
+    Public Property hpos As Integer?
+    Public Property is_reserved As Integer?
 
     Public Property links As Link()
 #End Region
@@ -40,8 +44,8 @@ Public Class GLPI_RackItem
         Dim Myinput As New GLPI_Input
         Myinput.input = Me
         ' DefaultValueHandling.Ignore leaves out every property still at 0 or Nothing, so id 0
-        ' on a new item is not sent, and neither is a position, orientation, hpos or
-        ' is_reserved of 0.
+        ' on a new item is not sent, and neither is a position of 0. orientation, hpos and
+        ' is_reserved are nullable, so their 0 is sent.
         Dim GLPI_API_Rest_Request_Object_JSON = JsonConvert.SerializeObject(Myinput, Formatting.Indented, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore, .DefaultValueHandling = DefaultValueHandling.Ignore})
         GLPI_API_Rest_Request.AddJsonBody(GLPI_API_Rest_Request_Object_JSON)
 
@@ -97,8 +101,8 @@ Public Class GLPI_RackItem
 
         Dim Myinput As New GLPI_Input
         Myinput.input = Me
-        ' Same settings as Post_GLPI: a property set to 0 or Nothing is left out of the body,
-        ' so this call can never send a value of 0.
+        ' Same settings as Post_GLPI: a property set to Nothing, or an Integer set to 0, is left
+        ' out of the body.
         Dim GLPI_API_Rest_Request_Object_JSON = JsonConvert.SerializeObject(Myinput, Formatting.Indented, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore, .DefaultValueHandling = DefaultValueHandling.Ignore})
         GLPI_API_Rest_Request.AddJsonBody(GLPI_API_Rest_Request_Object_JSON)
 
@@ -196,6 +200,8 @@ Public Class GLPI_RackItem
                     Me.orientation = Myitem.orientation
                     Me.bgcolor = Myitem.bgcolor
                     Me.hpos = Myitem.hpos
+                    Me.is_reserved = Myitem.is_reserved
+                    Me.links = Myitem.links
                 Case Net.HttpStatusCode.BadRequest
                     'Retour Statut 400 - Erreur dans le contenu de la requete
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, GLPI_API_Response_Body.Content.ToString)
@@ -207,11 +213,11 @@ Public Class GLPI_RackItem
             End Select
         Catch ex As Exception
             'Erreur avec la commande REST - Affichage d'un Log pour information puis levée d'une exception
-            Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then
                 Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
-            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
         End Try
     End Sub
 

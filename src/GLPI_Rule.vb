@@ -14,12 +14,19 @@ Public Class GLPI_Rule
     Public Property name As String
     Public Property description As String
     Public Property [match] As String
-    Public Property is_active As Integer
+    ''' <summary>
+    ''' Nullable, so Nothing is the value the serializer leaves out. Unlike the Integer fields, a 0
+    ''' here is sent: a rule can be deactivated.
+    ''' </summary>
+    Public Property is_active As Integer?
     Public Property comment As String
     Public Property date_mod As String
     Public Property is_recursive As Integer
     Public Property uuid As String
-    Public Property condition As Integer
+    ''' <summary>
+    ''' Nullable like is_active, so a condition of 0 is sent.
+    ''' </summary>
+    Public Property condition As Integer?
     Public Property date_creation As String
     Public Property links As Link()
 
@@ -48,9 +55,8 @@ Public Class GLPI_Rule
         input.input = Me
         Dim jsonserializers As New JsonSerializerSettings
         jsonserializers.NullValueHandling = NullValueHandling.Ignore
-        ' Fields at their default value are left out. Every Integer at 0 (id, is_active,
-        ' condition, and so on) and every Nothing string never reach the server, so 0 cannot be
-        ' sent as a value.
+        ' Fields at their default value are left out: every Integer at 0 (id, ranking, and so
+        ' on) and every Nothing. is_active and condition are nullable, so their 0 is sent.
         jsonserializers.DefaultValueHandling = DefaultValueHandling.Ignore
         request.AddJsonBody(JsonConvert.SerializeObject(input, Formatting.Indented, jsonserializers))
 
@@ -215,9 +221,9 @@ Public Class GLPI_Rule
             End Select
         Catch ex As Exception
             'gestion du debogage
-            Ecriture_Log(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name, "Erreur ID" & id)
+            Ecriture_Log(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name, "Erreur ID" & Identifiant)
             If My.Settings.DEBUG_Appli Then Ecriture_Log(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name, ex.Message)
-            Throw New ArgumentException(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name + " - " + "Erreur ID" & id & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
+            Throw New ArgumentException(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name + " - " + "Erreur ID" & Identifiant & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
         End Try
 
     End Sub

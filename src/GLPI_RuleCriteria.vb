@@ -10,7 +10,11 @@ Public Class GLPI_RuleCriteria
     Public Property id As Integer
     Public Property rules_id As Integer
     Public Property criteria As String
-    Public Property condition As Integer
+    ''' <summary>
+    ''' Nullable, so Nothing is the value the serializer leaves out. Unlike the Integer fields, a 0
+    ''' here (the "is" comparison) is sent.
+    ''' </summary>
+    Public Property condition As Integer?
     Public Property pattern As String
     Public Property links As Link()
 
@@ -38,8 +42,8 @@ Public Class GLPI_RuleCriteria
         input.input = Me
         Dim jsonserializers As New JsonSerializerSettings
         jsonserializers.NullValueHandling = NullValueHandling.Ignore
-        ' Nothing strings and Integer zeros are dropped, so id, rules_id or condition at 0 are
-        ' absent from the body.
+        ' Nothing values and Integer zeros are dropped, so id or rules_id at 0 are absent from
+        ' the body. condition is nullable, so its 0 is sent.
         jsonserializers.DefaultValueHandling = DefaultValueHandling.Ignore
         request.AddJsonBody(JsonConvert.SerializeObject(input, Formatting.Indented, jsonserializers))
 
@@ -159,9 +163,9 @@ Public Class GLPI_RuleCriteria
             End Select
         Catch ex As Exception
             'gestion du debogage
-            Ecriture_Log(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name, "Erreur ID" & id)
+            Ecriture_Log(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name, "Erreur ID" & Identifiant)
             If My.Settings.DEBUG_Appli Then Ecriture_Log(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name, ex.Message)
-            Throw New ArgumentException(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name + " - " + "Erreur ID" & id & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
+            Throw New ArgumentException(Me.ToString() + " " + System.Reflection.MethodInfo.GetCurrentMethod().Name + " - " + "Erreur ID" & Identifiant & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
         End Try
     End Sub
 End Class

@@ -44,6 +44,7 @@ Public Class GlpiTests
         Dim changement As New GLPI_Change(24)
         Assert.Equal(24, changement.id)
         Assert.Equal(1, changement.is_recursive)
+        Assert.Equal(2, New GLPI_Entity(1).level)
     End Sub
 
     <Fact>
@@ -55,6 +56,9 @@ Public Class GlpiTests
         regle.name = "Affectation accueil"
         regle.Put_GLPI()
         Assert.Equal("Affectation accueil", New GLPI_Rule(regle.id).name)
+        Dim chargee As New GLPI_Rule(regle.id) With {.is_active = 0}
+        chargee.Put_GLPI()
+        Assert.Equal(0, New GLPI_Rule(regle.id).is_active)
         regle.Delete_GLPI()
         Assert.Equal(0, New GLPI_Rule(regle.id).id)
         Dim modele As New GLPI_PeripheralModel With {.name = "Caméra J8"}
