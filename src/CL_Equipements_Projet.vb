@@ -109,7 +109,7 @@ Public Class CL_Equipements_Projet
                                     ' DBNull IP gives "" through ToString, so no address is added.
                                     If Row("IP").ToString <> "" And port = 1 Then
                                         Port_reseau.NetworkName__ipaddresses = New Dictionary(Of String, String) From {
-                                            {"-1", IIf(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, 12) & Format(Int(Mid(Row("IP").ToString, 13)) + (index - 1), "000")).ToString}
+                                            {"-1", If(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, InStrRev(Row("IP").ToString, ".")) & Format(Int(Mid(Row("IP").ToString, InStrRev(Row("IP").ToString, ".") + 1)) + (index - 1), "000"))}
                                         }
                                         ' Set only together with an address, so ports without an
                                         ' address are posted without it.
@@ -150,7 +150,7 @@ Public Class CL_Equipements_Projet
                                     Port_reseau.items_id = Materiel.id
                                     If Row("IP").ToString <> "" And port = 1 Then
                                         Port_reseau.NetworkName__ipaddresses = New Dictionary(Of String, String) From {
-                                            {"-1", IIf(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, 12) & Format(Int(Mid(Row("IP").ToString, 13)) + (index - 1), "000")).ToString}
+                                            {"-1", If(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, InStrRev(Row("IP").ToString, ".")) & Format(Int(Mid(Row("IP").ToString, InStrRev(Row("IP").ToString, ".") + 1)) + (index - 1), "000"))}
                                         }
                                         Port_reseau._create_children = True
                                     End If
@@ -188,7 +188,7 @@ Public Class CL_Equipements_Projet
 
                                     If Row("IP").ToString <> "" And port = 1 Then
                                         Port_reseau.NetworkName__ipaddresses = New Dictionary(Of String, String) From {
-                                            {"-1", IIf(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, 12) & Format(Int(Mid(Row("IP").ToString, 13)) + (index - 1), "000")).ToString}
+                                            {"-1", If(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, InStrRev(Row("IP").ToString, ".")) & Format(Int(Mid(Row("IP").ToString, InStrRev(Row("IP").ToString, ".") + 1)) + (index - 1), "000"))}
                                         }
                                         Port_reseau._create_children = True
                                     End If
@@ -229,7 +229,7 @@ Public Class CL_Equipements_Projet
 
                                     If Row("IP").ToString <> "" And port = 1 Then
                                         Port_reseau.NetworkName__ipaddresses = New Dictionary(Of String, String) From {
-                                            {"-1", IIf(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, 12) & Format(Int(Mid(Row("IP").ToString, 13)) + (index - 1), "000")).ToString}
+                                            {"-1", If(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, InStrRev(Row("IP").ToString, ".")) & Format(Int(Mid(Row("IP").ToString, InStrRev(Row("IP").ToString, ".") + 1)) + (index - 1), "000"))}
                                         }
                                         Port_reseau._create_children = True
                                     End If
@@ -268,7 +268,7 @@ Public Class CL_Equipements_Projet
 
                                     If Row("IP").ToString <> "" And port = 1 Then
                                         Port_reseau.NetworkName__ipaddresses = New Dictionary(Of String, String) From {
-                                            {"-1", IIf(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, 12) & Format(Int(Mid(Row("IP").ToString, 13)) + (index - 1), "000")).ToString}
+                                            {"-1", If(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, InStrRev(Row("IP").ToString, ".")) & Format(Int(Mid(Row("IP").ToString, InStrRev(Row("IP").ToString, ".") + 1)) + (index - 1), "000"))}
                                         }
                                         Port_reseau._create_children = True
                                     End If
@@ -308,7 +308,7 @@ Public Class CL_Equipements_Projet
 
                                     If Row("IP").ToString <> "" And port = 1 Then
                                         Port_reseau.NetworkName__ipaddresses = New Dictionary(Of String, String) From {
-                                            {"-1", IIf(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, 12) & Format(Int(Mid(Row("IP").ToString, 13)) + (index - 1), "000")).ToString}
+                                            {"-1", If(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, InStrRev(Row("IP").ToString, ".")) & Format(Int(Mid(Row("IP").ToString, InStrRev(Row("IP").ToString, ".") + 1)) + (index - 1), "000"))}
                                         }
                                         Port_reseau._create_children = True
                                     End If
@@ -345,7 +345,7 @@ Public Class CL_Equipements_Projet
 
                                     If Row("IP").ToString <> "" And port = 1 Then
                                         Port_reseau.NetworkName__ipaddresses = New Dictionary(Of String, String) From {
-                                            {"-1", IIf(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, 12) & Format(Int(Mid(Row("IP").ToString, 13)) + (index - 1), "000")).ToString}
+                                            {"-1", If(index = 1, Row("IP").ToString, Mid(Row("IP").ToString, 1, InStrRev(Row("IP").ToString, ".")) & Format(Int(Mid(Row("IP").ToString, InStrRev(Row("IP").ToString, ".") + 1)) + (index - 1), "000"))}
                                         }
                                         Port_reseau._create_children = True
                                     End If

@@ -828,7 +828,11 @@ Module Fonctions_GLPI
                             ' with an empty connection.
                             If Not match Then
                                 If donneeip Then
-                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, "")
+                                    If doe Then
+                                        Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, "")
+                                    Else
+                                        Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, "")
+                                    End If
                                 Else
                                     Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", "")
                                 End If
@@ -903,10 +907,9 @@ Module Fonctions_GLPI
                     End Select
 
                     For Each item In rackitem
-                        ' Compared as-is against lowercase names, unlike the LCase used on port
-                        ' links. Item types must therefore already be lowercase in the response to
-                        ' be listed.
-                        Select Case item.itemtype
+                        ' Compared after LCase, like the port links, so class names such as
+                        ' "Computer" match too.
+                        Select Case LCase(item.itemtype)
                             Case "networkequipment"
                                 Dim E_reseau As New GLPI_NetworkEquipment(Convert.ToInt32(item.items_id))
                                 Dt_Element.Rows.Add(Compteur, E_reseau.name)

@@ -39,12 +39,13 @@ Public Class SOPlanning_Project
         Next
         Try
             Result_Statut = client.Execute(request)
-            ' Any status other than OK is only logged, and the method returns normally.
+            ' Any status other than OK is logged, then raised through the Catch below.
             Select Case Result_Statut.StatusCode
                 Case HttpStatusCode.OK
 
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, Result_Statut.Content.ToString)
+                    Throw New Exception(Result_Statut.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)
@@ -86,6 +87,8 @@ Public Class SOPlanning_Project
                     Me.delivery = Projectdata_values.delivery
                     Me.link = Projectdata_values.link
                     Me.status = Projectdata_values.status
+                    Me.status_id = Projectdata_values.status_id
+                    Me.charge = Projectdata_values.charge
                     Me.name = Projectdata_values.name
                     Me.comment = Projectdata_values.comment
                 Case HttpStatusCode.BadRequest
@@ -165,8 +168,7 @@ Public Class SOPlanning_Task
         Next
         Try
             Result_Statut = client.Execute(request)
-            ' On a non-OK status the function reaches its end without a Return, so it returns
-            ' Nothing after logging.
+            ' A non-OK status is logged, then raised through the Catch below.
             Select Case Result_Statut.StatusCode
                 Case HttpStatusCode.OK
                     Dim Taskdata_values As SOPlanning_Task = JsonConvert.DeserializeObject(Of SOPlanning_Result_TaskID)(Result_Statut.Content.ToString).data
@@ -176,6 +178,7 @@ Public Class SOPlanning_Task
                     Return "ID" & Me.task_id
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, Result_Statut.Content.ToString)
+                    Throw New Exception(Result_Statut.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & task_id)
@@ -216,7 +219,9 @@ Public Class SOPlanning_Task
                     Me.start_date = SOPlanningdata_values.start_date
                     Me.end_date = SOPlanningdata_values.end_date
                     Me.start_hour = SOPlanningdata_values.start_hour
+                    Me.start_time = SOPlanningdata_values.start_time
                     Me.end_hour = SOPlanningdata_values.end_hour
+                    Me.end_time = SOPlanningdata_values.end_time
                     Me.duration = SOPlanningdata_values.duration
                     Me.title = SOPlanningdata_values.title
                     Me.comment = SOPlanningdata_values.comment

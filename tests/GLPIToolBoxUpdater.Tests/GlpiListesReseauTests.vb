@@ -43,8 +43,9 @@ Public Class GlpiListesReseauTests
                       GLPI_List_PhoneType, GLPI_List_RackType, GLPI_List_ClusterType, GLPI_List_ComputerModel,
                       GLPI_List_NetworkEquipmentModel, GLPI_List_PeripheralModel, GLPI_List_PDUModel, GLPI_List_PhoneModel,
                       GLPI_List_EnclosureModel, GLPI_List_Itemtypeliaison, GLPI_List_Solutionlogicielle}.Select(AddressOf Noms))
+        ' Une entrée par point d'accès synoptique, aucune en double.
         Assert.Equal({"ComputerType", "NetworkEquipmentType", "PDUType", "PeripheralType", "PhoneType"},
-                     GLPI_List_Itemtypesynoptique.Select(Function(s) s.itemtype).Distinct().OrderBy(Function(t) t))
+                     GLPI_List_Itemtypesynoptique.Select(Function(s) s.itemtype).OrderBy(Function(t) t))
         Assert.Equal(46, Assert.Single(GLPI_List_Peripheralmodeltoolboxconfigurateurca).id)
         Assert.Equal({2}, GLPI_List_Group_User_RespTravaux.Select(Function(g) g.users_id))
         Assert.Equal({2, 3}, GLPI_List_Group_User_SuiviTravaux.Select(Function(g) g.users_id))
@@ -145,7 +146,8 @@ Public Class GlpiListesReseauTests
         Dim table = F_GLPI_Connection("computer", 50, doe:=True)
         Assert.Equal({"Port", "IP", "MAC", "Connecté à"}, table.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName))
         Assert.Equal({"1 (eth0)", "192.168.1.20/24 - 192.168.1.254", "aa:bb:cc:00:00:01", "SW-Coeur port n° 24"}, table.Rows(0).ItemArray.Select(Function(v) CStr(v)))
-        Assert.Equal("2 (eth1)", table.Rows(1)("Port"))
+        ' Port sans lien : sa propre MAC, puis une connexion vide.
+        Assert.Equal({"2 (eth1)", "", "aa:bb:cc:00:00:02", ""}, table.Rows(1).ItemArray.Select(Function(v) v.ToString()))
         Assert.Equal(2, table.Rows.Count)
     End Sub
 
@@ -153,7 +155,8 @@ Public Class GlpiListesReseauTests
     Public Sub J10_Ce_Qui_Est_Dans_Une_Baie_Ou_Un_Coffret_Par_Position()
         Dim baie = F_GLPI_Element("rack", 66)
         Assert.Equal({"1 Onduleur baie", "2 PC-Vidéo", "3 SW-Coeur"}, baie.Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)))
-        Assert.Equal("Caméra Hall", Assert.Single(F_GLPI_Element("enclosure", 71).Rows.Cast(Of DataRow)())("Equipement"))
+        ' Le PC du coffret a le nom de classe "Computer" pour itemtype, comme GLPI le renvoie.
+        Assert.Equal({"1 Caméra Hall", "2 PC-Vidéo"}, F_GLPI_Element("enclosure", 71).Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)))
     End Sub
 
     <Fact>
@@ -162,6 +165,8 @@ Public Class GlpiListesReseauTests
         Dim equipements As New CL_Equipements_Projet
         equipements.DT_equipements.Rows.Add("computer", "Ordinateurs", "Poste", 34, 2, 2, "192.168.001.010", 0)
         equipements.DT_equipements.Rows.Add("peripheral", "Périphériques", "Caméra", 31, 1, 1, "", 59)
+        ' Adresse non complétée de zéros, pour deux appareils.
+        equipements.DT_equipements.Rows.Add("peripheral", "Périphériques", "Caméra", 31, 1, 2, "10.0.0.5", 0)
         equipements.P_Ajout_Equipement(projet)
 
         ' Les liens du projet, lus comme sous-objets du projet.
@@ -169,7 +174,7 @@ Public Class GlpiListesReseauTests
         requete.AddHeader("app-token", GLPI_API_APP_TOKEN).AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
         Dim liens = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of GLPI_ProjectItem))(
             New RestSharp.RestClient(GLPI_API_URL & "/Project/73/Item_Project").Execute(requete).Content)
-        Assert.Equal({"computer", "computer", "peripheral"}, liens.Select(Function(l) l.itemtype))
+        Assert.Equal({"computer", "computer", "peripheral", "peripheral", "peripheral"}, liens.Select(Function(l) l.itemtype))
         Assert.Equal(59, liens(2).items_id)
         For i = 0 To 1
             Dim poste As New GLPI_Computer(liens(i).items_id)
@@ -177,6 +182,7 @@ Public Class GlpiListesReseauTests
             Assert.Equal({"01", "02"}, F_ListGLPI_NetworkPort("computer", poste.id).Select(Function(p) p.name))
             Assert.Equal("192.168.001.01" & i, F_ListGLPI_IPAddress("computer", poste.id))
         Next
+        Assert.Equal({"10.0.0.5", "10.0.0.006"}, liens.Skip(3).Select(Function(l) F_ListGLPI_IPAddress("peripheral", l.items_id)))
     End Sub
 
 End Class

@@ -36,17 +36,19 @@ Public Class KizeoSOPlanningTests
     <Fact>
     Public Sub J14_Projet_Modifie_Et_Tache_Creee()
         Dim projet As New SOPlanning_Project("CH042")
-        Assert.Equal("Chantier Ecole Jules Ferry", projet.name)
+        Assert.Equal({"Chantier Ecole Jules Ferry", "12", "1"}, {projet.name, projet.charge, projet.status_id})
         projet.name = "Chantier Ecole Jules Ferry - tranche 2"
         projet.delivery = "2024-07-12"
         projet.Put_SOPlanning()
         Dim relu As New SOPlanning_Project("CH042")
         Assert.Equal({"CH042", "Chantier Ecole Jules Ferry - tranche 2", "2024-07-12", "Pose cameras"}, {relu.id, relu.name, relu.delivery, relu.comment})
+        ' Un projet inconnu du serveur : la modification refusée lève.
+        Assert.Throws(Of ArgumentException)(Sub() Call New SOPlanning_Project With {.id = "CH999", .name = "Inconnu"}.Put_SOPlanning())
 
-        Dim tache As New SOPlanning_Task With {.project_id = "CH042", .user_id = "TEC1", .start_date = "2024-07-01", .end_date = "2024-07-02", .title = "Pose"}
+        Dim tache As New SOPlanning_Task With {.project_id = "CH042", .user_id = "TEC1", .start_date = "2024-07-01", .end_date = "2024-07-02", .start_time = "08:00", .end_time = "12:00", .title = "Pose"}
         Assert.Equal("ID8", tache.Post_SOPlanning())
         Dim lue As New SOPlanning_Task(8)
-        Assert.Equal({"8", "CH042", "TEC1", "2024-07-01", "2024-07-02", "Pose"}, {lue.task_id, lue.project_id, lue.user_id, lue.start_date, lue.end_date, lue.title})
+        Assert.Equal({"8", "CH042", "TEC1", "2024-07-01", "2024-07-02", "08:00", "12:00", "Pose"}, {lue.task_id, lue.project_id, lue.user_id, lue.start_date, lue.end_date, lue.start_time, lue.end_time, lue.title})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
