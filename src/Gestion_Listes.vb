@@ -1408,6 +1408,36 @@ Public Class Gestion_Listes
             Throw New ArgumentException("Erreur " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " (" & RessourcesTemp & ")" & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
         End Try
 
+
+        'Itemtypesynoptique (PluginFieldsPeripheraltypesynoptique)
+        RessourcesTemp = "PluginFieldsPeripheraltypesynoptique"
+        API_CLient = New RestClient(GLPI_API_URL & "/" & RessourcesTemp)
+        Requete = New RestRequest()
+        Requete.AddHeader("Accept", "application/json")
+        Requete.AddHeader("app-token", GLPI_API_APP_TOKEN)
+        Requete.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
+        Requete.AddQueryParameter("range", GLPI_API_GET_Range)
+
+        Try
+            'Initialisation de la liste
+            Reponse = API_CLient.Execute(Requete)
+
+            'Traitement de la réponse
+            Select Case Reponse.StatusCode
+                Case HttpStatusCode.OK, HttpStatusCode.PartialContent
+                    GLPI_List_Itemtypesynoptique.AddRange(JsonConvert.DeserializeObject(Of List(Of GLPI_PluginFieldsItemtypesynoptique))(Reponse.Content.ToString()))
+                Case Else
+                    Log.Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod.Name, Reponse.Content.ToString)
+            End Select
+
+        Catch ex As Exception
+            Log.Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod.Name, "Erreur " & RessourcesTemp)
+            If My.Settings.DEBUG_Appli = True Then
+                Log.Ecriture_Log(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex.Message)
+            End If
+            Throw New ArgumentException("Erreur " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " (" & RessourcesTemp & ")" & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
+        End Try
+
         'Itemtypesynoptique (PluginFieldsPDUtypesynoptique)
         RessourcesTemp = "PluginFieldsPDUtypesynoptique"
         API_CLient = New RestClient(GLPI_API_URL & "/" & RessourcesTemp)

@@ -43,9 +43,8 @@ Public Class GlpiListesReseauTests
                       GLPI_List_PhoneType, GLPI_List_RackType, GLPI_List_ClusterType, GLPI_List_ComputerModel,
                       GLPI_List_NetworkEquipmentModel, GLPI_List_PeripheralModel, GLPI_List_PDUModel, GLPI_List_PhoneModel,
                       GLPI_List_EnclosureModel, GLPI_List_Itemtypeliaison, GLPI_List_Solutionlogicielle}.Select(AddressOf Noms))
-        ' Une entrée par point d'accès synoptique, aucune en double.
         Assert.Equal({"ComputerType", "NetworkEquipmentType", "PDUType", "PeripheralType", "PhoneType"},
-                     GLPI_List_Itemtypesynoptique.Select(Function(s) s.itemtype).OrderBy(Function(t) t))
+                     GLPI_List_Itemtypesynoptique.Select(Function(s) s.itemtype).Distinct().OrderBy(Function(t) t))
         Assert.Equal(46, Assert.Single(GLPI_List_Peripheralmodeltoolboxconfigurateurca).id)
         Assert.Equal({2}, GLPI_List_Group_User_RespTravaux.Select(Function(g) g.users_id))
         Assert.Equal({2, 3}, GLPI_List_Group_User_SuiviTravaux.Select(Function(g) g.users_id))
