@@ -23,6 +23,8 @@ Module Fontions_Document
 
     Public Function F_Document_Lecture(path As String) As PdfSharp.Pdf.PdfDocument
         Dim Document As PdfSharp.Pdf.PdfDocument = PdfReader.Open(path)
+        ' A PDF without a form has no /AcroForm entry, so it has no field to show.
+        If Not Document.Internals.Catalog.Elements.ContainsKey("/AcroForm") Then Return Document
 
         ' This shows one blocking message box per form field, so a form with many fields needs as
         ' many clicks.

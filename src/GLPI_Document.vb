@@ -34,8 +34,8 @@ Public Class GLPI_Document
 #Region "Methode HttpClient Téléchargement"
     ''' <summary>
     ''' Writes the document's file content into Repertoire under its stored filename and replaces
-    ''' any existing file there. Any failure, including a rejected filename, is rethrown as
-    ''' ArgumentException.
+    ''' any existing file there once the server has answered OK. Any failure, including a rejected
+    ''' filename or an error status, is rethrown as ArgumentException.
     ''' </summary>
     Public Sub Download_GLPI(Repertoire As String)
         Dim ClientGET = New RestClient(GLPI_API_URL & "/Document/" & CStr(Me.id))
@@ -51,11 +51,12 @@ Public Class GLPI_Document
             ' The path is resolved before the download, so a bad filename fails without a network
             ' call.
             Dim CheminFichier As String = Chemin_Local(Repertoire)
-            Dim ContenuFichier As Byte() = ClientGET.DownloadData(requestGet)
+            Dim response As IRestResponse = ClientGET.Execute(requestGet)
+            If response.StatusCode <> HttpStatusCode.OK Then Throw New Exception(response.StatusCode.ToString)
             If (File.Exists(CheminFichier)) Then
                 File.Delete(CheminFichier)
             End If
-            File.WriteAllBytes(CheminFichier, ContenuFichier)
+            File.WriteAllBytes(CheminFichier, response.RawBytes)
         Catch ex As Exception
             Log.Ecriture_Log(ToString & " " & Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
             If (My.Settings.DEBUG_Appli) Then
@@ -110,7 +111,8 @@ Public Class GLPI_Document
 
         'Call REST API     
         Try
-            ClientPOST.Execute(requestPost)
+            Dim response As IRestResponse = ClientPOST.Execute(requestPost)
+            If response.StatusCode <> HttpStatusCode.Created Then Throw New Exception(response.StatusCode.ToString)
         Catch ex As Exception
             Log.Ecriture_Log(ToString & " " & Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
             If (My.Settings.DEBUG_Appli) Then

@@ -39,9 +39,12 @@ Public Class GLPI_PeripheralModel
         If Chemin.Length <= Base.Length OrElse Not Chemin.StartsWith(Base, StringComparison.OrdinalIgnoreCase) Then
             Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Nom de fichier invalide")
         End If
-        Dim Retour As Byte() = CLIENT.DownloadData(REQUETE)
+        Dim Retour As IRestResponse = CLIENT.Execute(REQUETE)
+        If Retour.StatusCode <> Net.HttpStatusCode.OK Then
+            Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & Me.id)
+        End If
         ' An existing file with the same name is overwritten.
-        IO.File.WriteAllBytes(Chemin, Retour)
+        IO.File.WriteAllBytes(Chemin, Retour.RawBytes)
     End Sub
 
     ''' <summary>
@@ -173,11 +176,11 @@ Public Class GLPI_PeripheralModel
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, retour.Content.ToString)
             End Select
         Catch ex As Exception
-            Log.Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Log.Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then
                 Log.Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
-            Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
         End Try
     End Sub
 

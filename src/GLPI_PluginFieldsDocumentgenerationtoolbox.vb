@@ -53,13 +53,12 @@ Public Class GLPI_PluginFieldsDocumentgenerationtoolbox
 
             End Select
         Catch ex As Exception
-            ' id is the property, so it is still 0 unless it was copied before the failure.
-            Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)
+            Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & itemId)
             If My.Settings.DEBUG_Appli = True Then
                 Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
             ' The exception text is included only when DEBUG_Appli is on.
-            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & id & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & itemId & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
         End Try
     End Sub
     Public Sub New(ByVal itemtype As String, ByVal items_id As Integer)
@@ -74,15 +73,12 @@ Public Class GLPI_PluginFieldsDocumentgenerationtoolbox
         Try
             RestResponse = client.Execute(request)
 
-            ' Statuses other than 200, 400 and 401, including 0 for transport failures, are
-            ' neither logged nor thrown.
             Select Case RestResponse.StatusCode
                 Case 200 ' Ok
                     Dim Obj_GLPI_Computer = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsDocumentgenerationtoolbox())(RestResponse.Content.ToString)
 
-                    ' An empty result array makes this index throw, and the Catch turns that into
-                    ' an ArgumentException.
-                    Dim Item = Obj_GLPI_Computer(0)
+                    ' An empty result array leaves Item Nothing and the loop below empty.
+                    Dim Item = Obj_GLPI_Computer.FirstOrDefault()
 
                     For Each x In Obj_GLPI_Computer
                         ' Only the first row whose items_id matches exactly is copied; if none
@@ -101,6 +97,9 @@ Public Class GLPI_PluginFieldsDocumentgenerationtoolbox
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, RestResponse.Content.ToString)
 
                 Case 401 'Unauthorized
+                    Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, RestResponse.Content.ToString)
+
+                Case Else
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, RestResponse.Content.ToString)
 
             End Select

@@ -103,11 +103,12 @@ Public Class GLPI_PluginFieldsEntitysoplanning
         Try
             MyResponse = MyRestClient.Execute(Req)
             Select Case MyResponse.StatusCode
-                ' Only 200 counts as success. Any other status is logged but not raised, so the
-                ' caller cannot tell that the update failed.
+                ' Only 200 counts as success. Any other status is logged and raised through the
+                ' Catch below as ArgumentException.
                 Case HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, MyResponse.Content.ToString)
+                    Throw New Exception(MyResponse.StatusCode.ToString)
             End Select
 
         Catch ex As Exception
@@ -164,15 +165,14 @@ Public Class GLPI_PluginFieldsEntitysoplanning
             End Select
 
         Catch ex As Exception
-            ' Me.id may still be 0 here if the failure happened before the fields were copied.
-            Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then
                 Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
 
 
             Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name &
-                                        " - Erreur ID" & Me.id &
+                                        " - Erreur ID" & Id &
                                         IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
 
         End Try
@@ -185,9 +185,9 @@ Public Class GLPI_PluginFieldsEntitysoplanning
         Req.AddHeader("Accept", "application/json")
         Req.AddHeader("app-token", Variable_GLPI.GLPI_API_APP_TOKEN)
         Req.AddQueryParameter("session_token", Variable_GLPI.GLPI_API_SESSION_TOKEN)
-        ' The range 0-0 asks GLPI for only the first row matching both searchText filters, so the
-        ' loop below sees at most one record.
-        Req.AddQueryParameter("range", "0-0")
+        ' searchText matches items_id as a substring (1 also finds 11), so every matching row is
+        ' fetched and the loop below keeps the exact one.
+        Req.AddQueryParameter("range", GLPI_API_GET_Range)
         Req.AddQueryParameter("searchText[items_id]", items_id)
         Req.AddQueryParameter("searchText[itemtype]", itemtype)
 

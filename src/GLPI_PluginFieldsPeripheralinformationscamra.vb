@@ -80,8 +80,8 @@ Public Class GLPI_PluginFieldsPeripheralinformationscamra
     End Function
 
     ''' <summary>
-    ''' Me.id must already hold the server id because it forms the URL. Non-OK replies are only
-    ''' logged and nothing is returned, so the caller sees only exceptions.
+    ''' Me.id must already hold the server id because it forms the URL. Non-OK replies are logged
+    ''' and raised as ArgumentException.
     ''' </summary>
     Public Sub Put_GLPI()
         Dim client As RestClient = New RestClient(GLPI_API_URL & "/PluginFieldsPeripheralinformationscamra/" & Me.id.ToString)
@@ -107,6 +107,7 @@ Public Class GLPI_PluginFieldsPeripheralinformationscamra
                 Case System.Net.HttpStatusCode.OK
                 Case Else
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
@@ -160,9 +161,9 @@ Public Class GLPI_PluginFieldsPeripheralinformationscamra
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
             End Select
         Catch ex As Exception
-            Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
+            Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
-            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, ""))
         End Try
     End Sub
     ''' <summary>
@@ -175,8 +176,9 @@ Public Class GLPI_PluginFieldsPeripheralinformationscamra
         request.AddHeader("Accept", "application/json")
         request.AddHeader("app-token", GLPI_API_APP_TOKEN)
         request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
-        ' The range "0-0" asks for a single row, so at most one candidate reaches the loop.
-        request.AddQueryParameter("range", "0-" & 0)
+        ' searchText matches items_id as a substring (59 also finds 159), so every matching row is
+        ' fetched and the loop below keeps the exact one.
+        request.AddQueryParameter("range", GLPI_API_GET_Range)
         request.AddQueryParameter("searchText[items_id]", items_id)
         request.AddQueryParameter("searchText[itemtype]", itemtype)
         Dim response As IRestResponse = Nothing

@@ -47,8 +47,7 @@ Public Class GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca
                 Case HttpStatusCode.OK
                     '200
                     Dim GLPI_Element = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca)(response.Content.ToString())
-                    ' plugin_fields_containers_id, codificationentressortyfield and links are not
-                    ' copied and keep their defaults.
+                    ' plugin_fields_containers_id and links are not copied and keep their defaults.
                     Me.id = GLPI_Element.id
                     Me.items_id = GLPI_Element.items_id
                     Me.itemtype = GLPI_Element.itemtype
@@ -61,6 +60,7 @@ Public Class GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca
                     Me.utilisationdesentrefield = GLPI_Element.utilisationdesentrefield
                     Me.nombredesortiefield = GLPI_Element.nombredesortiefield
                     Me.utilisationdessortyfield = GLPI_Element.utilisationdessortyfield
+                    Me.codificationentressortyfield = GLPI_Element.codificationentressortyfield
                     Me.nombredeportbuslecteursurlacartefield = GLPI_Element.nombredeportbuslecteursurlacartefield
                 ' Non-200 statuses are only logged. The object keeps default values, including id
                 ' 0.
@@ -77,15 +77,14 @@ Public Class GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca
             End Select
 
         Catch ex As Exception
-            ' Me.id is normally still 0 here, so the log shows 0 and not the requested Id.
-            Log.Ecriture_Log(Me.ToString & " " & [MethodBase].GetCurrentMethod.Name, "Erreur ID" & Me.id)
+            Log.Ecriture_Log(Me.ToString & " " & [MethodBase].GetCurrentMethod.Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli = True Then
                 Log.Ecriture_Log(Me.ToString & " " & [MethodBase].GetCurrentMethod.Name, ex.Message())
             End If
 
             ' Every exception, including JSON errors, is rethrown as ArgumentException. ex.Message
             ' is added only when DEBUG_Appli is set.
-            Throw New ArgumentException(Me.ToString & " " & [MethodBase].GetCurrentMethod.Name & " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
+            Throw New ArgumentException(Me.ToString & " " & [MethodBase].GetCurrentMethod.Name & " - Erreur ID" & Id & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
 
         End Try
 
@@ -113,9 +112,8 @@ Public Class GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca
                 Case HttpStatusCode.OK
                     '200
                     Dim GLPI_List = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca())(response.Content.ToString())
-                    ' An empty JSON array makes GLPI_List(0) throw, and the Catch rethrows it as
-                    ' ArgumentException.
-                    Dim GLPI_Element = GLPI_List(0)
+                    ' An empty JSON array leaves GLPI_Element Nothing and the loop below empty.
+                    Dim GLPI_Element = GLPI_List.FirstOrDefault()
                     ' The first element with an equal items_id is used, and itemtype is not
                     ' compared again. If none match, every field keeps its default and id stays 0.
                     For Each GLPI_Element In GLPI_List
@@ -132,17 +130,19 @@ Public Class GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca
                             Me.utilisationdesentrefield = GLPI_Element.utilisationdesentrefield
                             Me.nombredesortiefield = GLPI_Element.nombredesortiefield
                             Me.utilisationdessortyfield = GLPI_Element.utilisationdessortyfield
+                            Me.codificationentressortyfield = GLPI_Element.codificationentressortyfield
                             Me.nombredeportbuslecteursurlacartefield = GLPI_Element.nombredeportbuslecteursurlacartefield
                             Exit For
                         End If
                     Next
-                ' There is no Case Else here, so any status other than 200, 400 or 401 is neither
-                ' logged nor raised.
                 Case HttpStatusCode.BadRequest
                     '400
                     Log.Ecriture_Log([MethodBase].GetCurrentMethod.Name, response.Content.ToString())
                 Case HttpStatusCode.Unauthorized
                     '401
+                    Log.Ecriture_Log([MethodBase].GetCurrentMethod.Name, response.Content.ToString())
+                Case Else
+                    'Message non pris en charge
                     Log.Ecriture_Log([MethodBase].GetCurrentMethod.Name, response.Content.ToString())
             End Select
 

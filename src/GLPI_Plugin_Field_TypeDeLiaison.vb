@@ -104,9 +104,10 @@ Public Class GLPI_PluginFieldsNetworkPortTypeliaison
 
                 Case Else
 
-                    ' A failed update is only logged. The caller gets no return value or exception
-                    ' for a non-OK status.
+                    ' A failed update is logged and raised through the Catch below as
+                    ' ArgumentException.
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
 
             End Select
 
@@ -164,15 +165,16 @@ Public Class GLPI_PluginFieldsNetworkPortTypeliaison
                 Case System.Net.HttpStatusCode.Unauthorized
                     ' Doit s'authentifier
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
+                Case Else
+                    Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
             End Select
 
         Catch ex As Exception
-            ' Me.id may still be 0 here, since it is set only after a successful read.
-            Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Erreur ID" & Me.id)
+            Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Erreur ID" & Id)
             If My.Settings.DEBUG_Appli Then
                 Log.Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
             End If
-            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name & " - Erreur ID" & Me.id & (IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, "")))
+            Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod.Name & " - Erreur ID" & Id & (IIf(My.Settings.DEBUG_Appli, ": " & ex.Message, "")))
         End Try
 
     End Sub
@@ -230,6 +232,8 @@ Public Class GLPI_PluginFieldsNetworkPortTypeliaison
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
                 Case System.Net.HttpStatusCode.Unauthorized
                     ' Doit s'authentifier
+                    Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
+                Case Else
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
             End Select
 

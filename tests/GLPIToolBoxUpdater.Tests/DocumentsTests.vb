@@ -11,6 +11,8 @@ Public Class DocumentsTests
         Dim document = F_Document_Creation("Etiquettes")
         P_Page_Etiquette(document, "networkequipment", "12", "000123")
         document.Save(fichier)
+        ' F_Document_Lecture lit aussi un PDF sans formulaire.
+        Assert.Equal(1, F_Document_Lecture(fichier).PageCount)
 
         Dim relu = PdfReader.Open(fichier, PdfDocumentOpenMode.Import)
         File.Delete(fichier)

@@ -44,6 +44,9 @@ Public Class GlpiTests
         Dim changement As New GLPI_Change(24)
         Assert.Equal(24, changement.id)
         Assert.Equal(1, changement.is_recursive)
+        ' Par itemtype + items_id : la ligne dont l'items_id est exactement 1, après celle de 11 ; id 0 quand rien ne correspond.
+        Assert.Equal("42", New GLPI_PluginFieldsEntitysoplanning("Entity", "1").soplanningidprojetfield)
+        Assert.Equal(0, New GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca("PeripheralModel", 999).id)
     End Sub
 
     <Fact>
@@ -60,8 +63,10 @@ Public Class GlpiTests
         Dim modele As New GLPI_PeripheralModel With {.name = "Caméra J8"}
         retour = modele.Post_GLPI()
         Assert.Equal("ID" & modele.id, retour)
+        Dim liaison As New GLPI_PluginFieldsNetworkPortTypeliaison(21)
         GLPI_API_SESSION_TOKEN = "jeton-perime"
         Assert.Equal("Accès non autorisé", New GLPI_Rule With {.name = "Refusée"}.Post_GLPI())
+        Assert.Throws(Of ArgumentException)(AddressOf liaison.Put_GLPI)
     End Sub
 
     <Fact>
@@ -89,6 +94,14 @@ Public Class GlpiTests
             modele.Search("dome")
             modele.Download_GLPI(reception)
             Assert.Equal({137, 80, 78, 71}, IO.File.ReadAllBytes(IO.Path.Combine(reception, "camera_dome.png")).Take(4).Select(Function(o) CInt(o)))
+            ' Session expirée : envoi et téléchargements refusés lèvent ArgumentException, les fichiers déjà reçus restent.
+            GLPI_API_SESSION_TOKEN = "jeton-perime"
+            Assert.Throws(Of ArgumentException)(Sub() envoi.Upload_GLPI(source))
+            document.filename = "rapport.pdf"
+            Assert.Throws(Of ArgumentException)(Sub() document.Download_GLPI(reception))
+            Assert.Throws(Of ArgumentException)(Sub() modele.Download_GLPI(reception))
+            Assert.Equal(IO.File.ReadAllBytes(source), IO.File.ReadAllBytes(IO.Path.Combine(reception, "rapport.pdf")))
+            Assert.Equal(Convert.FromBase64String("iVBORw0KGgoBAgME"), IO.File.ReadAllBytes(IO.Path.Combine(reception, "camera_dome.png")))
         Finally
             IO.Directory.Delete(dossier, True)
         End Try
