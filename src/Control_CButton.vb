@@ -131,6 +131,7 @@ Public Class Control_CButton
         MyBase.OnHandleCreated(e)
         ' Parent must already be set when the handle is created; repainting on the parent's colour
         ' change keeps the corner stroke matching it.
+        RemoveHandler Me.Parent.BackColorChanged, AddressOf Container_BackColorChanged
         AddHandler Me.Parent.BackColorChanged, AddressOf Container_BackColorChanged
     End Sub
 

@@ -78,7 +78,7 @@ Public Class Control_Spinning
 	End Property
 
 	Protected Overrides Sub OnPaint(e As PaintEventArgs)
-		Dim br = New Drawing.SolidBrush(circle_color)
+		Using br = New Drawing.SolidBrush(circle_color)
 		' When transparent, paints the overlapping siblings behind this control (higher child
 		' index) back to front into a parent-sized bitmap, then offsets it by -Left,-Top so it
 		' lines up under this control.
@@ -123,6 +123,7 @@ Public Class Control_Spinning
 			End Using
 			idx += 1
 		Next
+		End Using
 		MyBase.OnPaint(e)
 	End Sub
 

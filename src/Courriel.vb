@@ -15,7 +15,7 @@ Module Courriel
         Try
 
             'preparation de l envoi
-            Dim Smtp As New SmtpClient()
+            Using Smtp As New SmtpClient()
 
             'Identifiants
             Smtp.Credentials = New NetworkCredential(SMTP_User, SMTP_Pwd)
@@ -27,10 +27,9 @@ Module Courriel
             Smtp.EnableSsl = SMTP_SSL
 
             'corps du message
-            Dim Mailmessage As New MailMessage()
+            Using Mailmessage As New MailMessage()
 
             'Creation de l'objet du mail
-            Mailmessage = New MailMessage()
             ' The sender is the SMTP login, so the From address always matches the authenticated
             ' account.
             Mailmessage.From = New MailAddress(SMTP_User)
@@ -91,6 +90,8 @@ Module Courriel
 
             'envoi du mail
             Smtp.Send(Mailmessage)
+            End Using
+            End Using
 
         Catch ex As Exception
             Ecriture_Log("Envoi courriel SMTP '" & strObjet & "'", ex.Message)

@@ -75,14 +75,13 @@ Module Fonctions_Divers
         ' Leftover seconds below one minute are discarded. Example: 3725 gives 1 hour 2 minutes,
         ' returned as "1 heure et 2 minutes".
         Dim Minutes As Integer = (secondes - Heures * 3600) \ 60
-        Dim temp As String
+        Dim temp As String = ""
 
         If Heures > 0 Then temp = CStr(Heures) & " heure"
-        ' With no hours this still appends a space, so an input under 60 returns " ". Whole hours
-        ' with no minutes keep a trailing space, e.g. "2 heures ".
+        ' Whole hours with no minutes keep a trailing space, e.g. "2 heures ".
         If Heures > 1 Then
             temp = temp & "s "
-        Else
+        ElseIf Heures > 0 Then
             temp = temp & " "
         End If
         If Minutes > 0 Then temp = CStr(temp & IIf(Heures > 0, "et ", "") & Minutes & " minute")
@@ -192,14 +191,15 @@ Module Fonctions_Divers
             sResultat = sResultat.Replace("&laquo;", "«")
             sResultat = sResultat.Replace("&raquo;", "»")
 
-            sResultat = sResultat.Replace("&amp;", "&")
             sResultat = sResultat.Replace("&lt;", "<")
             sResultat = sResultat.Replace("&gt;", ">")
             sResultat = sResultat.Replace("&quot;", """")
 
-            sResultat = sResultat.Replace("&para;", "§")
+            sResultat = sResultat.Replace("&para;", "¶")
             sResultat = sResultat.Replace("&copy;", "©")
             sResultat = sResultat.Replace("&nbsp;", " ")
+            ' &amp; en dernier, pour qu'un "&amp;eacute;" donne "&eacute;" et non "é".
+            sResultat = sResultat.Replace("&amp;", "&")
         End If
 
         Return sResultat

@@ -89,6 +89,8 @@ Public Class IU_main
     Private Sub Newtonsoft_Json_DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
         'Téléchargement fichier Config
         Try
+            'Téléchargement raté ou annulé : on s'arrête là
+            If e.Error IsNot Nothing OrElse e.Cancelled Then Throw If(e.Error, New OperationCanceledException())
             P_Affichage_Info("Téléchargement GLPI_Apps_Settings...")
 
             Dim webClient As New System.Net.WebClient
@@ -98,6 +100,7 @@ Public Class IU_main
             P_Affichage_Info("Téléchargement en cours...", False)
         Catch ex As Exception
             P_Affichage_Info("Téléchargement Echoué !", False)
+            BT_installer.Enabled = True
         End Try
     End Sub
 
@@ -140,6 +143,7 @@ Public Class IU_main
                     P_Affichage_Info("Téléchargement en cours...", False)
                 Catch ex As Exception
                     P_Affichage_Info("Téléchargement Echoué !", False)
+                    BT_installer.Enabled = True
                 End Try
 
 
@@ -156,6 +160,7 @@ Public Class IU_main
             End If
         Catch ex As Exception
             P_Affichage_Info("Verification version Echoué !", False)
+            BT_installer.Enabled = True
         End Try
 
     End Sub
@@ -166,6 +171,8 @@ Public Class IU_main
     Private Sub GLPIToolBox_DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
         Dim test As Boolean = False
         Try
+            'Archive non téléchargée : l'ancienne version est gardée
+            If e.Error IsNot Nothing OrElse e.Cancelled Then Throw If(e.Error, New OperationCanceledException())
 
             P_Affichage_Info("Téléchargement Terminé !", False)
 
@@ -244,6 +251,7 @@ Public Class IU_main
             P_Affichage_Info("Téléchargement en cours...", False)
         Catch ex As Exception
             P_Affichage_Info("Téléchargement Echoué !", False)
+            BT_installer.Enabled = True
         End Try
     End Sub
 

@@ -23,7 +23,7 @@ Module Procedures_Agenda
         SW.WriteLine("TITLE:" & contact.Fonction)
         SW.WriteLine("TEL;WORK;VOICE:" & contact.Telephone)
         SW.WriteLine("TEL;CELL;VOICE:" & contact.Portable)
-        SW.WriteLine("X-MS - OL -DEFAULT-POSTAL-ADDRESS:0")
+        SW.WriteLine("X-MS-OL-DEFAULT-POSTAL-ADDRESS:0")
         SW.WriteLine("EMAIL;WORK;PREF;INTERNET:" & contact.Courriel)
         ' Write is used instead of WriteLine, so the file ends without a trailing line break.
         SW.Write("END:VCARD")
@@ -47,8 +47,9 @@ Module Procedures_Agenda
         SW.WriteLine("BEGIN:VCALENDAR")
         SW.WriteLine("VERSION:2.0")
         SW.WriteLine("BEGIN:VEVENT")
-        SW.WriteLine("SUMMARY:" & rendezvous.Titre)
-        SW.WriteLine("DESCRIPTION:" & rendezvous.Description)
+        ' Texte échappé selon la RFC 5545 (\ ; , et sauts de ligne en \n)
+        SW.WriteLine("SUMMARY:" & (rendezvous.Titre & "").Replace("\", "\\").Replace(";", "\;").Replace(",", "\,"))
+        SW.WriteLine("DESCRIPTION:" & (rendezvous.Description & "").Replace("\", "\\").Replace(";", "\;").Replace(",", "\,").Replace(vbCrLf, "\n").Replace(vbCr, "\n").Replace(vbLf, "\n"))
         If rendezvous.Journee = True Then
             SW.WriteLine("DTSTART;VALUE=DATE:" & Format(rendezvous.Debut, "yyyyMMdd"))
             ' An all-day DTEND is exclusive in iCalendar, so one day is added: Fin on day 4 gives

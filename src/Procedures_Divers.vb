@@ -12,7 +12,7 @@ Module Procedures_Divers
     ''' DEBUG_Appli is on.
     ''' </summary>
     Public Sub P_Ouvrir_ExeRepFile(chemin As String)
-        Dim Start As New Process
+        Using Start As New Process
 
         Try
             Start.StartInfo.FileName = chemin
@@ -24,6 +24,7 @@ Module Procedures_Divers
                 Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, erreur.Message)
             End If
         End Try
+        End Using
 
     End Sub
 
@@ -293,7 +294,7 @@ Module Procedures_Divers
         Dim font = New PdfSharp.Drawing.XFont("Roboto", 14, PdfSharp.Drawing.XFontStyleEx.Bold)
 
         'Setup du QR code à intégrer
-        Dim QR_code As Image = Fonctions_QRCode.F_QRCode_Generation("https://glpitoolbox.example/qr.php?item=" & Replace(glpi_categorie, "networkequipment", "network") & "&id=" & glpi_id, 70, 70)
+        Using QR_code As Image = Fonctions_QRCode.F_QRCode_Generation("https://glpitoolbox.example/qr.php?item=" & Replace(glpi_categorie, "networkequipment", "network") & "&id=" & glpi_id, 70, 70)
 
         'Création pdf
         Dim page = document.AddPage
@@ -305,12 +306,12 @@ Module Procedures_Divers
         page.Width = XUnit.FromMillimeter(64)
         ' The graphics object is created after the size is set, so drawing uses the label
         ' dimensions.
-        Dim gfx = PdfSharp.Drawing.XGraphics.FromPdfPage(page)
+        Using gfx = PdfSharp.Drawing.XGraphics.FromPdfPage(page)
 
         '-----------------------------------
         ' ---------Ajout du logo
         '-----------------------------------
-        Dim image_stream_logo As MemoryStream = New MemoryStream()
+        Using image_stream_logo As MemoryStream = New MemoryStream()
         ' The bitmap resource is written as PNG into memory so PDFsharp can load it as an XImage.
         ' It is placed 5 pt from the left and 4 pt from the top at its size at 96 dpi (pixels x
         ' 72 / 96 pt), since the PNG may carry no resolution and PDFsharp would then take 72 dpi.
@@ -322,7 +323,7 @@ Module Procedures_Divers
         '--------------------------------------
         ' ---------Ajout du QR code
         '--------------------------------------
-        Dim image_stream_QR As MemoryStream = New MemoryStream() 'Permet de convertir le QR_Code image en image supportée par le module PDF
+        Using image_stream_QR As MemoryStream = New MemoryStream() 'Permet de convertir le QR_Code image en image supportée par le module PDF
         QR_code.Save(image_stream_QR, Imaging.ImageFormat.Png)
         ' The QR bitmap is 70 pixels square. Width minus 55 puts its left edge about 126 pt in,
         ' leaving 55 pt, which holds the 52.5 pt that 70 pixels take at 96 dpi.
@@ -335,6 +336,10 @@ Module Procedures_Divers
         gfx.DrawString("INV" & glpi_inventaire, font, XBrushes.Black,
                   New XRect(40, 30, page.Width.Point - 50, page.Height.Point - 30),
                   XStringFormats.CenterLeft)
+        End Using
+        End Using
+        End Using
+        End Using
     End Sub
 
 End Module

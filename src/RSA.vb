@@ -17,7 +17,7 @@ Public Class RSA
     Public Function RSA_Encrypt(ByVal value As String, ByVal publicKey As String) As String
         ' The 2048-bit key made here is replaced by FromXmlString, so the imported key sets the
         ' size.
-        Dim rsaProvider = New RSACryptoServiceProvider(2048)
+        Using rsaProvider = New RSACryptoServiceProvider(2048)
         Dim plainText As Byte() = Encoding.UTF8.GetBytes(value)
         rsaProvider.FromXmlString(publicKey)
         ' True selects OAEP padding. With a 2048-bit key, the UTF-8 text can be at most 256 - 2*20
@@ -26,23 +26,25 @@ Public Class RSA
         ' Clears the key from the provider before returning.
         rsaProvider.Clear()
         Return Convert.ToBase64String(cipher)
+        End Using
     End Function
 
     ''' <summary>
     ''' Decrypt string with Private Key
     ''' </summary>
     Public Function RSA_Decrypt(ByVal value As String, ByVal privateKeyXML As String) As String
-        Dim rsaProvider = New RSACryptoServiceProvider(2048)
+        Using rsaProvider = New RSACryptoServiceProvider(2048)
         Dim cipher As Byte() = Convert.FromBase64String(value)
         rsaProvider.FromXmlString(privateKeyXML)
         ' Needs OAEP as in RSA_Encrypt, and an XML key that includes the private parts.
         Dim text As Byte() = rsaProvider.Decrypt(cipher, True)
         rsaProvider.Clear()
         Return Encoding.UTF8.GetString(text)
+        End Using
     End Function
 
     Public Function XmlPublicKeyToPem(xmlPublicKey As String) As String
-        Dim csp As RSACryptoServiceProvider = New RSACryptoServiceProvider()
+        Using csp As RSACryptoServiceProvider = New RSACryptoServiceProvider()
         csp.FromXmlString(xmlPublicKey)
 
         Dim ret As String
@@ -57,6 +59,7 @@ Public Class RSA
         ret = sw.ToString()
 
         Return ret
+        End Using
     End Function
 
 End Class

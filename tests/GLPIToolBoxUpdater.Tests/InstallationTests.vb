@@ -116,9 +116,23 @@ Public Class InstallationTests
     End Sub
 
     <Fact>
+    Public Sub J2_Archive_Absente_Garde_L_Ancienne_Version()
+        ' Le serveur annonce une autre version sans en avoir l'archive : l'installée doit rester.
+        Directory.CreateDirectory(Path.GetDirectoryName(installe))
+        File.Copy(Path.Combine(dossier, "GLPIToolBox.exe"), installe)
+        File.WriteAllText(Path.Combine(serveur, "GLPI_Apps_Settings.json"), "{""GLPIToolBox_VERSION"":""2.3.4.6""}")
+        DemarrerServeur()
+        Lancer("-g=y")
+        Assert.True(programme.WaitForExit(60000), "la fenêtre ne s'est pas fermée après le décompte")
+        Assert.Contains("GET /GLPIToolBoxV2.3.4.6.zip", Requetes_Serveur())
+        Assert.True(File.Exists(installe), "l'ancienne version a été supprimée")
+        Assert.Equal(VERSION_SERVEUR, FileVersionInfo.GetVersionInfo(installe).FileVersion)
+    End Sub
+
+    <Fact>
     Public Sub J2_Serveur_Injoignable_N_Installe_Rien()
-        ' Personne n'écoute sur le port : le téléchargement raté laisse Newtonsoft.Json.dll vide, la
-        ' vérification de version ne peut plus tourner ; rien n'est installé, la fenêtre reste ouverte.
+        ' Personne n'écoute sur le port : le téléchargement de Newtonsoft.Json.dll échoue et
+        ' l'installation s'arrête là ; rien n'est installé, la fenêtre reste ouverte.
         Lancer("-g=y")
         Assert.False(programme.WaitForExit(8000))
         Assert.False(File.Exists(installe))

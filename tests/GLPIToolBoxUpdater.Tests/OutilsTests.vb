@@ -57,8 +57,9 @@ Public Class OutilsTests
     <Fact>
     Public Sub J18_ICS_D_Un_Rendez_Vous_A_L_Heure()
         Dim dossier = Dossier_Test("agenda_j18h")
-        P_Creation_ICS(dossier, New INFO_RDV With {.Titre = "Visite", .Debut = New Date(2024, 3, 4, 9, 30, 0), .Fin = New Date(2024, 3, 4, 11, 0, 0)})
+        P_Creation_ICS(dossier, New INFO_RDV With {.Titre = "Visite", .Description = "Badges, lecteurs; portes" & vbCrLf & "2e étage", .Debut = New Date(2024, 3, 4, 9, 30, 0), .Fin = New Date(2024, 3, 4, 11, 0, 0)})
         Dim lignes = File.ReadAllLines(Path.Combine(dossier, "Visite.ics"))
+        Assert.Contains("DESCRIPTION:Badges\, lecteurs\; portes\n2e étage", lignes)
         Assert.Contains("DTSTART:20240304T093000", lignes)
         Assert.Contains("DTEND:20240304T110000", lignes)
         Directory.Delete(dossier, True)
