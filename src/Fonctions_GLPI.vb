@@ -195,8 +195,8 @@ Module Fonctions_GLPI
 
             Select Case queryresult.StatusCode
                 Case HttpStatusCode.OK
-                    Dim Ipatype() As GLPI_IPAddress = JsonConvert.DeserializeObject(Of GLPI_IPAddress())(queryresult.Content.ToString)
-                    For Each item As GLPI_IPAddress In Ipatype
+                    Dim Result_IPAddress() As GLPI_IPAddress = JsonConvert.DeserializeObject(Of GLPI_IPAddress())(queryresult.Content.ToString)
+                    For Each item As GLPI_IPAddress In Result_IPAddress
                         If mainitem Then
                             ' The searchText result is checked again for the exact id, so only
                             ' addresses of this item are kept.
@@ -248,18 +248,18 @@ Module Fonctions_GLPI
         Dim Interface_reseaux As New GLPI_NetworkName(networkname_id)
 
         Dim Port_reseaux As New GLPI_NetworkPort(Interface_reseaux.items_id)
-        Dim Port_reseaux_infocom As New GLPI_PluginFieldsNetworkPortTypeliaison("NetworkPort", Port_reseaux.id)
-        If IsNothing(Port_reseaux_infocom) Then
+        Dim Port_reseaux_liaison As New GLPI_PluginFieldsNetworkPortTypeliaison("NetworkPort", Port_reseaux.id)
+        If IsNothing(Port_reseaux_liaison) Then
             str_MasquePasserelle = ""
         Else
-            If IsNothing(Port_reseaux_infocom.masquedesousrseaufield) Then
+            If IsNothing(Port_reseaux_liaison.masquedesousrseaufield) Then
                 ' A missing mask is shown as "xx" so that the gateway still appears in its place.
-                str_MasquePasserelle = "xx" & " - " & Port_reseaux_infocom.passerellefield
+                str_MasquePasserelle = "xx" & " - " & Port_reseaux_liaison.passerellefield
             Else
                 If CIDR Then
-                    str_MasquePasserelle = F_Convert_MasqueToDecimale(Port_reseaux_infocom.masquedesousrseaufield) & " - " & Port_reseaux_infocom.passerellefield
+                    str_MasquePasserelle = F_Convert_MasqueToDecimale(Port_reseaux_liaison.masquedesousrseaufield) & " - " & Port_reseaux_liaison.passerellefield
                 Else
-                    str_MasquePasserelle = Port_reseaux_infocom.masquedesousrseaufield & " - " & Port_reseaux_infocom.passerellefield
+                    str_MasquePasserelle = Port_reseaux_liaison.masquedesousrseaufield & " - " & Port_reseaux_liaison.passerellefield
                 End If
             End If
         End If
@@ -324,8 +324,8 @@ Module Fonctions_GLPI
 
             Select Case queryresult.StatusCode
                 Case HttpStatusCode.OK
-                    Dim Portetherneruseype() As GLPI_NetworkPort = JsonConvert.DeserializeObject(Of GLPI_NetworkPort())(queryresult.Content.ToString)
-                    For Each item As GLPI_NetworkPort In Portetherneruseype
+                    Dim Result_Port() As GLPI_NetworkPort = JsonConvert.DeserializeObject(Of GLPI_NetworkPort())(queryresult.Content.ToString)
+                    For Each item As GLPI_NetworkPort In Result_Port
                         ' The searchText result is checked again for the exact owner id.
                         If item.items_id = items_id Then
                             str_macaddress &= item.mac & ", "
@@ -383,10 +383,10 @@ Module Fonctions_GLPI
 
             Select Case queryresult.StatusCode
                 Case HttpStatusCode.OK
-                    Dim Portetherneruseype As List(Of GLPI_NetworkPort) = JsonConvert.DeserializeObject(Of List(Of GLPI_NetworkPort))(queryresult.Content.ToString)
+                    Dim Result_Port As List(Of GLPI_NetworkPort) = JsonConvert.DeserializeObject(Of List(Of GLPI_NetworkPort))(queryresult.Content.ToString)
                     ' Filtered again by exact items_id, since only exact owners should be
                     ' returned.
-                    Return Portetherneruseype.FindAll(Function(x As GLPI_NetworkPort) x.items_id = items_id)
+                    Return Result_Port.FindAll(Function(x As GLPI_NetworkPort) x.items_id = items_id)
                 Case HttpStatusCode.BadRequest
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, queryresult.Content.ToString)
                     Return Nothing
@@ -467,17 +467,17 @@ Module Fonctions_GLPI
                                             Dim Computer_link As New GLPI_Computer(idport_link.items_id)
                                             Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "peripheral"
-                                            Dim Computer_link As New GLPI_Peripheral(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim Peripheral_link As New GLPI_Peripheral(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Peripheral_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "pdu"
-                                            Dim Computer_link As New GLPI_PDU(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim PDU_link As New GLPI_PDU(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & PDU_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "phone"
-                                            Dim Computer_link As New GLPI_Phone(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim Phone_link As New GLPI_Phone(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Phone_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "enclosure"
-                                            Dim Computer_link As New GLPI_Enclosure(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim Enclosure_link As New GLPI_Enclosure(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Enclosure_link.name & " port n° " & idport_link.logical_number & ", "
                                     End Select
                                 End If
                             Next
@@ -505,17 +505,17 @@ Module Fonctions_GLPI
                                             Dim Computer_link As New GLPI_Computer(idport_link.items_id)
                                             Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "peripheral"
-                                            Dim Computer_link As New GLPI_Peripheral(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim Peripheral_link As New GLPI_Peripheral(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Peripheral_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "pdu"
-                                            Dim Computer_link As New GLPI_PDU(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim PDU_link As New GLPI_PDU(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & PDU_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "phone"
-                                            Dim Computer_link As New GLPI_Phone(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim Phone_link As New GLPI_Phone(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Phone_link.name & " port n° " & idport_link.logical_number & ", "
                                         Case "enclosure"
-                                            Dim Computer_link As New GLPI_Enclosure(idport_link.items_id)
-                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Computer_link.name & " port n° " & idport_link.logical_number & ", "
+                                            Dim Enclosure_link As New GLPI_Enclosure(idport_link.items_id)
+                                            Varconnection &= "Port n°" & Port.logical_number & " sur " & Enclosure_link.name & " port n° " & idport_link.logical_number & ", "
                                     End Select
                                 End If
                             Next
@@ -678,52 +678,52 @@ Module Fonctions_GLPI
                                             End If
                                             match = True
                                         Case "peripheral"
-                                            Dim Computer_link As New GLPI_Peripheral(idport_link.items_id)
+                                            Dim Peripheral_link As New GLPI_Peripheral(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Peripheral_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Peripheral_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Peripheral_link.name & " port n° " & idport_link.logical_number)
                                             End If
                                             match = True
                                         Case "pdu"
-                                            Dim Computer_link As New GLPI_PDU(idport_link.items_id)
+                                            Dim PDU_link As New GLPI_PDU(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, PDU_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, PDU_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", PDU_link.name & " port n° " & idport_link.logical_number)
 
                                             End If
                                             match = True
                                         Case "phone"
-                                            Dim Computer_link As New GLPI_Phone(idport_link.items_id)
+                                            Dim Phone_link As New GLPI_Phone(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Phone_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Phone_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Phone_link.name & " port n° " & idport_link.logical_number)
                                             End If
                                             match = True
                                         Case "enclosure"
-                                            Dim Computer_link As New GLPI_Enclosure(idport_link.items_id)
+                                            Dim Enclosure_link As New GLPI_Enclosure(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Enclosure_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Enclosure_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Enclosure_link.name & " port n° " & idport_link.logical_number)
 
                                             End If
                                             match = True
@@ -773,51 +773,51 @@ Module Fonctions_GLPI
                                             End If
                                             match = True
                                         Case "peripheral"
-                                            Dim Computer_link As New GLPI_Peripheral(idport_link.items_id)
+                                            Dim Peripheral_link As New GLPI_Peripheral(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Peripheral_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Peripheral_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Peripheral_link.name & " port n° " & idport_link.logical_number)
                                             End If
                                             match = True
                                         Case "pdu"
-                                            Dim Computer_link As New GLPI_PDU(idport_link.items_id)
+                                            Dim PDU_link As New GLPI_PDU(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, PDU_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, PDU_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", PDU_link.name & " port n° " & idport_link.logical_number)
                                             End If
                                             match = True
                                         Case "phone"
-                                            Dim Computer_link As New GLPI_Phone(idport_link.items_id)
+                                            Dim Phone_link As New GLPI_Phone(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Phone_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Phone_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Phone_link.name & " port n° " & idport_link.logical_number)
                                             End If
                                             match = True
                                         Case "enclosure"
-                                            Dim Computer_link As New GLPI_Enclosure(idport_link.items_id)
+                                            Dim Enclosure_link As New GLPI_Enclosure(idport_link.items_id)
                                             If donneeip Then
                                                 If doe Then
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Port.mac, Enclosure_link.name & " port n° " & idport_link.logical_number)
                                                 Else
-                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Computer_link.name & " port n° " & idport_link.logical_number)
+                                                    Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", ipaddress, Enclosure_link.name & " port n° " & idport_link.logical_number)
                                                 End If
                                             Else
-                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Computer_link.name & " port n° " & idport_link.logical_number)
+                                                Dt_Connection.Rows.Add(Port.logical_number & " (" & Port.name & ")", Enclosure_link.name & " port n° " & idport_link.logical_number)
                                             End If
                                             match = True
                                     End Select
@@ -917,17 +917,17 @@ Module Fonctions_GLPI
                                 Dim Computer As New GLPI_Computer(Convert.ToInt32(item.items_id))
                                 Dt_Element.Rows.Add(Compteur, Computer.name)
                             Case "peripheral"
-                                Dim Computer As New GLPI_Peripheral(Convert.ToInt32(item.items_id))
-                                Dt_Element.Rows.Add(Compteur, Computer.name)
+                                Dim Peripheral As New GLPI_Peripheral(Convert.ToInt32(item.items_id))
+                                Dt_Element.Rows.Add(Compteur, Peripheral.name)
                             Case "pdu"
-                                Dim Computer As New GLPI_PDU(Convert.ToInt32(item.items_id))
-                                Dt_Element.Rows.Add(Compteur, Computer.name)
+                                Dim PDU As New GLPI_PDU(Convert.ToInt32(item.items_id))
+                                Dt_Element.Rows.Add(Compteur, PDU.name)
                             Case "phone"
-                                Dim Computer As New GLPI_Phone(Convert.ToInt32(item.items_id))
-                                Dt_Element.Rows.Add(Compteur, Computer.name)
+                                Dim Phone As New GLPI_Phone(Convert.ToInt32(item.items_id))
+                                Dt_Element.Rows.Add(Compteur, Phone.name)
                             Case "enclosure"
-                                Dim Computer As New GLPI_Enclosure(Convert.ToInt32(item.items_id))
-                                Dt_Element.Rows.Add(Compteur, Computer.name)
+                                Dim Enclosure As New GLPI_Enclosure(Convert.ToInt32(item.items_id))
+                                Dt_Element.Rows.Add(Compteur, Enclosure.name)
                         End Select
                         Compteur += 1
                     Next
@@ -1028,12 +1028,12 @@ Module Fonctions_GLPI
     End Function
 
     Public Function F_SearchGLPI_PDUModel(search_id As Integer) As GLPI_PDUModel
-        Dim phonemodel As GLPI_PDUModel = GLPI_List_PDUModel.Find(Function(x As GLPI_PDUModel) x.id = search_id)
-        If IsNothing(phonemodel) Then
-            phonemodel = New GLPI_PDUModel(search_id)
-            GLPI_List_PDUModel.Add(phonemodel)
+        Dim pdumodel As GLPI_PDUModel = GLPI_List_PDUModel.Find(Function(x As GLPI_PDUModel) x.id = search_id)
+        If IsNothing(pdumodel) Then
+            pdumodel = New GLPI_PDUModel(search_id)
+            GLPI_List_PDUModel.Add(pdumodel)
         End If
-        Return phonemodel
+        Return pdumodel
     End Function
 
     Public Function F_SearchGLPI_ComputerModel(search_id As Integer) As GLPI_ComputerModel

@@ -82,13 +82,13 @@ Public Class GLPI_Change
             Select Case response.StatusCode
                 ' Both 200 and 201 count as success here.
                 Case HttpStatusCode.OK, HttpStatusCode.Created
-                    Dim objTicket As JObject = JObject.Parse(response.Content)
+                    Dim ParsedResponse As JObject = JObject.Parse(response.Content)
 
                     ' Val turns the id text into a number, e.g. "42" gives 42. Text that is
                     ' not numeric gives 0.
-                    Me.id = Val(objTicket.GetValue("id").ToString)
+                    Me.id = Val(ParsedResponse.GetValue("id").ToString)
 
-                    Post_GLPI = "ID" & objTicket.GetValue("id").ToString
+                    Post_GLPI = "ID" & ParsedResponse.GetValue("id").ToString
 
                 Case HttpStatusCode.BadRequest
                     Ecriture_Log($"{MethodBase.GetCurrentMethod().Name}", response.Content.ToString)
@@ -250,13 +250,13 @@ Public Class GLPI_ItemChange
         InputBody.input = Me
 
         'Ignore les méthodes vides
-        Dim ProjectSettings = New JsonSerializerSettings() With {
+        Dim ChangeSettings = New JsonSerializerSettings() With {
             .NullValueHandling = NullValueHandling.Ignore,
             .DefaultValueHandling = DefaultValueHandling.Ignore
         }
 
         'On converti l'objet en Json
-        request.AddJsonBody(JsonConvert.SerializeObject(InputBody, Formatting.Indented, ProjectSettings))
+        request.AddJsonBody(JsonConvert.SerializeObject(InputBody, Formatting.Indented, ChangeSettings))
 
         Try
             response = client.Execute(request)
@@ -265,12 +265,12 @@ Public Class GLPI_ItemChange
                 ' Only 201 counts as success here. Any other code, 200 included, returns the
                 ' status name and leaves id as it was.
                 Case HttpStatusCode.Created
-                    Dim objTicket As JObject = JObject.Parse(response.Content)
+                    Dim ParsedResponse As JObject = JObject.Parse(response.Content)
 
                     ' Same rule as above: non-numeric id text gives 0.
-                    Me.id = Val(objTicket.GetValue("id").ToString)
+                    Me.id = Val(ParsedResponse.GetValue("id").ToString)
 
-                    Post_GLPI = "ID" & objTicket.GetValue("id").ToString
+                    Post_GLPI = "ID" & ParsedResponse.GetValue("id").ToString
 
                 Case HttpStatusCode.BadRequest
                     Ecriture_Log($"{MethodBase.GetCurrentMethod().Name}", response.Content.ToString)
@@ -317,13 +317,13 @@ Public Class GLPI_Change_Ticket
         InputBody.input = Me
 
         'Ignore les méthodes vides
-        Dim ProjectSettings = New JsonSerializerSettings() With {
+        Dim ChangeSettings = New JsonSerializerSettings() With {
             .NullValueHandling = NullValueHandling.Ignore,
             .DefaultValueHandling = DefaultValueHandling.Ignore
         }
 
         'On converti l'objet en Json
-        request.AddJsonBody(JsonConvert.SerializeObject(InputBody, Formatting.Indented, ProjectSettings))
+        request.AddJsonBody(JsonConvert.SerializeObject(InputBody, Formatting.Indented, ChangeSettings))
 
         Try
             response = client.Execute(request)
@@ -332,12 +332,12 @@ Public Class GLPI_Change_Ticket
                 ' Only 201 counts as success. Any other code returns the status name and
                 ' leaves id as it was.
                 Case HttpStatusCode.Created
-                    Dim objTicket As JObject = JObject.Parse(response.Content)
+                    Dim ParsedResponse As JObject = JObject.Parse(response.Content)
 
                     ' Non-numeric id text gives 0 through Val.
-                    Me.id = Val(objTicket.GetValue("id").ToString)
+                    Me.id = Val(ParsedResponse.GetValue("id").ToString)
 
-                    Post_GLPI = "ID" & objTicket.GetValue("id").ToString
+                    Post_GLPI = "ID" & ParsedResponse.GetValue("id").ToString
 
                 Case HttpStatusCode.BadRequest
                     Ecriture_Log($"{MethodBase.GetCurrentMethod().Name}", response.Content.ToString)

@@ -35,11 +35,11 @@ Public Class GLPI_ComputerModel
     ''' </summary>
     ''' <param name="Id">ID de l'objet à récupéré</param>
     Sub New(ByVal Id As Integer)
-        Dim client_getuserbyid As New RestClient(GLPI_API_URL + "/ComputerModel/" & Id)
-        Dim request_getuserbyid As RestRequest = New RestRequest(Method.GET)
-        request_getuserbyid.AddHeader("Accept", "application/json")
-        request_getuserbyid.AddHeader("app-token", GLPI_API_APP_TOKEN)
-        request_getuserbyid.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
+        Dim client As New RestClient(GLPI_API_URL + "/ComputerModel/" & Id)
+        Dim request As RestRequest = New RestRequest(Method.GET)
+        request.AddHeader("Accept", "application/json")
+        request.AddHeader("app-token", GLPI_API_APP_TOKEN)
+        request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
 
         Dim reponse_ComputerModel As IRestResponse = Nothing
         ' ID 0 means no model: it returns an empty record without calling the API, and since this
@@ -51,7 +51,7 @@ Public Class GLPI_ComputerModel
             Return
         End If
         Try
-            reponse_ComputerModel = client_getuserbyid.Execute(request_getuserbyid)
+            reponse_ComputerModel = client.Execute(request)
             ' Non-OK statuses are only logged. The record then has id 0 like the ID 0 case, but
             ' name is Nothing rather than "".
             Select Case reponse_ComputerModel.StatusCode

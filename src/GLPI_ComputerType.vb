@@ -44,17 +44,17 @@ Public Class GLPI_ComputerType
     Sub New(ByVal Id As Integer)
         ' The ID goes in the path, so Id 5 requests GLPI_API_URL + "/ComputerType/5". There is no
         ' zero check here, so Id 0 is still sent.
-        Dim client_getuserbyid As New RestClient(GLPI_API_URL + "/ComputerType/" & Id)
-        Dim request_getuserbyid As RestRequest = New RestRequest(Method.GET)
-        request_getuserbyid.AddHeader("Accept", "application/json")
-        request_getuserbyid.AddHeader("app-token", GLPI_API_APP_TOKEN)
+        Dim client As New RestClient(GLPI_API_URL + "/ComputerType/" & Id)
+        Dim request As RestRequest = New RestRequest(Method.GET)
+        request.AddHeader("Accept", "application/json")
+        request.AddHeader("app-token", GLPI_API_APP_TOKEN)
         ' The app token travels as a header and the session token as a query parameter.
-        request_getuserbyid.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
+        request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
 
         Dim reponse_ComputerType As IRestResponse = Nothing
 
         Try
-            reponse_ComputerType = client_getuserbyid.Execute(request_getuserbyid)
+            reponse_ComputerType = client.Execute(request)
             ' Only OK fills the object; any other status is logged and leaves the defaults (id 0,
             ' name Nothing) without throwing.
             Select Case reponse_ComputerType.StatusCode

@@ -166,26 +166,26 @@ Public Class GLPI_Enclosure
             Select Case response.StatusCode
 
                 Case HttpStatusCode.OK '200
-                    Dim str As Object = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Enclosure)(response.Content.ToString)
+                    Dim tempEnclosure As Object = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Enclosure)(response.Content.ToString)
 
                     ' Only these fields are copied from the response. is_recursive, users_id_tech,
                     ' groups_id_tech, links and the dates stay at their defaults, so a later
                     ' Put_GLPI does not send them.
-                    Me.id = str.id
-                    Me.name = str.name
-                    Me.entities_id = str.entities_id
-                    Me.locations_id = str.locations_id
-                    Me.serial = str.serial
-                    Me.otherserial = str.otherserial
+                    Me.id = tempEnclosure.id
+                    Me.name = tempEnclosure.name
+                    Me.entities_id = tempEnclosure.entities_id
+                    Me.locations_id = tempEnclosure.locations_id
+                    Me.serial = tempEnclosure.serial
+                    Me.otherserial = tempEnclosure.otherserial
                     ' enclosuremodels_id is a String. Text like "12" is kept as "12", but
                     ' non-numeric text becomes "0". Because "0" is not Nothing, it is still
                     ' serialized.
-                    Me.enclosuremodels_id = Int(Val(str.enclosuremodels_id))
-                    Me.orientation = str.orientation
-                    Me.power_supplies = str.power_supplies
-                    Me.states_id = str.states_id
-                    Me.comment = str.comment
-                    Me.manufacturers_id = str.manufacturers_id
+                    Me.enclosuremodels_id = Int(Val(tempEnclosure.enclosuremodels_id))
+                    Me.orientation = tempEnclosure.orientation
+                    Me.power_supplies = tempEnclosure.power_supplies
+                    Me.states_id = tempEnclosure.states_id
+                    Me.comment = tempEnclosure.comment
+                    Me.manufacturers_id = tempEnclosure.manufacturers_id
 
                 Case HttpStatusCode.BadRequest '400 - Bad request with the error message returned
                     'le serveur n'a pas compris la requête car la syntaxe est incorrecte.
@@ -242,19 +242,19 @@ Public Class GLPI_Enclosure
                 Case HttpStatusCode.OK, HttpStatusCode.PartialContent '200, 206
                     ' Only element 0 is used. If the array is empty, indexing throws and the Catch
                     ' rethrows it as ArgumentException.
-                    Dim str As Object = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Enclosure())(response.Content.ToString)(0)
-                    Me.id = str.id
-                    Me.name = str.name
-                    Me.entities_id = str.entities_id
-                    Me.locations_id = str.locations_id
-                    Me.serial = str.serial
-                    Me.otherserial = str.otherserial
-                    Me.enclosuremodels_id = Int(Val(str.enclosuremodels_id))
-                    Me.orientation = str.orientation
-                    Me.power_supplies = str.power_supplies
-                    Me.states_id = str.states_id
-                    Me.comment = str.comment
-                    Me.manufacturers_id = str.manufacturers_id
+                    Dim tempEnclosure As Object = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Enclosure())(response.Content.ToString)(0)
+                    Me.id = tempEnclosure.id
+                    Me.name = tempEnclosure.name
+                    Me.entities_id = tempEnclosure.entities_id
+                    Me.locations_id = tempEnclosure.locations_id
+                    Me.serial = tempEnclosure.serial
+                    Me.otherserial = tempEnclosure.otherserial
+                    Me.enclosuremodels_id = Int(Val(tempEnclosure.enclosuremodels_id))
+                    Me.orientation = tempEnclosure.orientation
+                    Me.power_supplies = tempEnclosure.power_supplies
+                    Me.states_id = tempEnclosure.states_id
+                    Me.comment = tempEnclosure.comment
+                    Me.manufacturers_id = tempEnclosure.manufacturers_id
 
                 Case HttpStatusCode.BadRequest '400 -  Bad request with the error message returned
                     'le serveur n'a pas compris la requête car la syntaxe est incorrecte.

@@ -25,24 +25,24 @@ Public Class GLPI_EnclosureItem
         request.AddHeader("Accept", "application/json")
         request.AddHeader("app-token", GLPI_API_APP_TOKEN)
         request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
-        Dim SearchResult As IRestResponse = Nothing
+        Dim response As IRestResponse = Nothing
         Try
-            SearchResult = client.Execute(request)
-            Select Case SearchResult.StatusCode
+            response = client.Execute(request)
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.OK
                     ' Only these five fields are copied, so links stays unset.
-                    Dim N = JsonConvert.DeserializeObject(Of GLPI_EnclosureItem)(SearchResult.Content.ToString)
+                    Dim N = JsonConvert.DeserializeObject(Of GLPI_EnclosureItem)(response.Content.ToString)
                     id = N.id
                     enclosures_id = N.enclosures_id
                     itemtype = N.itemtype
                     items_id = N.items_id
                     position = N.position
                 Case Net.HttpStatusCode.BadRequest
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                 Case Net.HttpStatusCode.Unauthorized
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                 Case Else
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
 
             End Select
         Catch ex As Exception
@@ -59,43 +59,43 @@ Public Class GLPI_EnclosureItem
         Dim retour As String
         Dim client As New RestClient(GLPI_API_URL + "/Item_Enclosure")
         Dim request As New RestRequest(Method.POST)
-        Dim SearchResult As IRestResponse = Nothing
+        Dim response As IRestResponse = Nothing
         request.AddHeader("Accept", "application/json")
         request.AddHeader("app-token", GLPI_API_APP_TOKEN)
         request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
         '////// renvoi un JSON avec le message d'erreur :{"0":"ERROR_RIGHT_MISSING","1":"Missing rights"}
 
 
-        Dim J As New GLPI_Input
+        Dim InputBody As New GLPI_Input
         ' The record is wrapped so that its fields travel under the input member of the body.
-        J.input = Me
+        InputBody.input = Me
         Dim jsonSettings As New JsonSerializerSettings
         ' Nulls and zero values are dropped, so a new item with id 0 sends no id and the server
         ' assigns one. For the same reason, a position or items_id of 0 can never be sent.
         jsonSettings.NullValueHandling = NullValueHandling.Ignore
         jsonSettings.DefaultValueHandling = DefaultValueHandling.Ignore
-        request.AddJsonBody(JsonConvert.SerializeObject(J, Formatting.Indented, jsonSettings))
+        request.AddJsonBody(JsonConvert.SerializeObject(InputBody, Formatting.Indented, jsonSettings))
         Try
-            SearchResult = client.Execute(request)
-            Select Case SearchResult.StatusCode
+            response = client.Execute(request)
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.Created
                     ' GLPI a crée le périphérique avec succès.
                     'retourne {"id":<id>, "message":"élément ajouté avec succès"}  
-                    Dim json As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(SearchResult.Content)
+                    Dim json As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(response.Content)
                     ' Storing the new id lets a later Put_GLPI or Delete_GLPI address this record.
                     ' For {"id":42} the return value is "ID42".
                     id = Val(json.GetValue("id").ToString)
                     retour = "ID" + json.GetValue("id").ToString
                 Case Net.HttpStatusCode.BadRequest
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                     retour = "Erreur de requête"
                 Case Net.HttpStatusCode.Unauthorized
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                     retour = "Accès non autorisé"
                 Case Else
                     ' Other statuses are not logged. The enum name is returned instead, such as
                     ' "InternalServerError".
-                    retour = SearchResult.StatusCode.ToString
+                    retour = response.StatusCode.ToString
 
             End Select
         Catch ex As Exception
@@ -115,24 +115,24 @@ Public Class GLPI_EnclosureItem
     Public Sub Put_GLPI()
         Dim client As New RestClient(GLPI_API_URL + "/Item_Enclosure/" + id.ToString)
         Dim request As New RestRequest(Method.PUT)
-        Dim SearchResult As IRestResponse = Nothing
+        Dim response As IRestResponse = Nothing
         request.AddHeader("Accept", "application/json")
         request.AddHeader("app-token", GLPI_API_APP_TOKEN)
         request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
 
-        Dim J As New GLPI_Input
-        J.input = Me
+        Dim InputBody As New GLPI_Input
+        InputBody.input = Me
         Dim jsonSettings As New JsonSerializerSettings
         jsonSettings.NullValueHandling = NullValueHandling.Ignore
         jsonSettings.DefaultValueHandling = DefaultValueHandling.Ignore
-        request.AddJsonBody(JsonConvert.SerializeObject(J, Formatting.Indented, jsonSettings))
+        request.AddJsonBody(JsonConvert.SerializeObject(InputBody, Formatting.Indented, jsonSettings))
         Try
-            SearchResult = client.Execute(request)
-            Select Case SearchResult.StatusCode
+            response = client.Execute(request)
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.OK
                 Case Else
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
-                    Throw New Exception(SearchResult.StatusCode.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
 
             End Select
         Catch ex As Exception
@@ -145,19 +145,19 @@ Public Class GLPI_EnclosureItem
 
         Dim client As New RestClient(GLPI_API_URL + "/Item_Enclosure/" + id.ToString)
         Dim request As New RestRequest(Method.DELETE)
-        Dim SearchResult As IRestResponse = Nothing
+        Dim response As IRestResponse = Nothing
         request.AddHeader("Accept", "application/json")
         request.AddHeader("app-token", GLPI_API_APP_TOKEN)
         request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
         ' force_purge removes the record outright instead of moving it to the trash.
         request.AddQueryParameter("force_purge", "true")
         Try
-            SearchResult = client.Execute(request)
-            Select Case SearchResult.StatusCode
+            response = client.Execute(request)
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.OK
                 Case Else
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
-                    Throw New Exception(SearchResult.StatusCode.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
+                    Throw New Exception(response.StatusCode.ToString)
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)

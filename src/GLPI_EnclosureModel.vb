@@ -33,7 +33,7 @@ Public Class GLPI_EnclosureModel
         request.AddHeader("Accept", "application/json")
         request.AddHeader("app-token", GLPI_API_APP_TOKEN)
         request.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
-        Dim SearchResult As IRestResponse = Nothing
+        Dim response As IRestResponse = Nothing
         ' An id of 0 gives a blank model without contacting the server.
         If itemId = 0 Then
             id = 0
@@ -43,21 +43,21 @@ Public Class GLPI_EnclosureModel
             Return
         End If
         Try
-            SearchResult = client.Execute(request)
-            Select Case SearchResult.StatusCode
+            response = client.Execute(request)
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.OK
-                    Dim N = JsonConvert.DeserializeObject(Of GLPI_EnclosureModel)(SearchResult.Content.ToString)
+                    Dim N = JsonConvert.DeserializeObject(Of GLPI_EnclosureModel)(response.Content.ToString)
                     id = N.id
                     name = N.name
                     comment = N.comment
                 ' Failed statuses are only logged. The caller gets an object with default values
                 ' and no exception.
                 Case Net.HttpStatusCode.BadRequest
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                 Case Net.HttpStatusCode.Unauthorized
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                 Case Else
-                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, SearchResult.Content.ToString)
+                    Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
 
             End Select
         Catch ex As Exception

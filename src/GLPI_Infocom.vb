@@ -72,11 +72,11 @@ Public Class GLPI_Infocom
             Select Case response.StatusCode
 
                 Case System.Net.HttpStatusCode.Created
-                    Dim SearchJson As JObject = JObject.Parse(response.Content)
+                    Dim ParsedResponse As JObject = JObject.Parse(response.Content)
                     ' Val turns the returned id text into a number and gives 0 if it is not
                     ' numeric. With an id of 42, the result is "ID42".
-                    Me.id = Val(SearchJson.GetValue("id").ToString)
-                    Resultat = "ID" & SearchJson.GetValue("id").ToString
+                    Me.id = Val(ParsedResponse.GetValue("id").ToString)
+                    Resultat = "ID" & ParsedResponse.GetValue("id").ToString
                 Case System.Net.HttpStatusCode.BadRequest
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString())
                     Resultat = "Erreur de requête"
@@ -175,16 +175,16 @@ Public Class GLPI_Infocom
                     ' Only id, items_id, itemtype, entities_id and the buy, use, warranty and
                     ' inventory fields are copied. The rest keep their defaults, so a later
                     ' Put_GLPI on this instance sends only those values.
-                    Dim SearchJson = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Infocom)(response.Content.ToString())
-                    Me.id = SearchJson.id
-                    Me.items_id = SearchJson.items_id
-                    Me.itemtype = SearchJson.itemtype
-                    Me.entities_id = SearchJson.entities_id
-                    Me.buy_date = SearchJson.buy_date
-                    Me.use_date = SearchJson.use_date
-                    Me.warranty_duration = SearchJson.warranty_duration
-                    Me.warranty_date = SearchJson.warranty_date
-                    Me.inventory_date = SearchJson.inventory_date
+                    Dim tempInfocom = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Infocom)(response.Content.ToString())
+                    Me.id = tempInfocom.id
+                    Me.items_id = tempInfocom.items_id
+                    Me.itemtype = tempInfocom.itemtype
+                    Me.entities_id = tempInfocom.entities_id
+                    Me.buy_date = tempInfocom.buy_date
+                    Me.use_date = tempInfocom.use_date
+                    Me.warranty_duration = tempInfocom.warranty_duration
+                    Me.warranty_date = tempInfocom.warranty_date
+                    Me.inventory_date = tempInfocom.inventory_date
                 Case System.Net.HttpStatusCode.BadRequest
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString())
                 Case System.Net.HttpStatusCode.Unauthorized

@@ -20,7 +20,7 @@ Public Class GLPI_ItemTicket
         Dim Client As RestSharp.RestClient = New RestSharp.RestClient(GLPI_API_URL + "/Item_Ticket")
         Dim Request As RestSharp.RestRequest = New RestSharp.RestRequest(RestSharp.Method.POST)
         Dim Response As RestSharp.IRestResponse = Nothing
-        Dim test As String
+        Dim Message_Renvoyé As String
         Dim data As GLPI_Input = New GLPI_Input
 
         'Create Request
@@ -49,16 +49,16 @@ Public Class GLPI_ItemTicket
                     ' Overwrites id with the server's number: {"id": 57} gives id 57 and returns
                     ' "ID57".
                     id = Val(jobj.GetValue("id").ToString)
-                    test = "ID" + jobj.GetValue("id").ToString
+                    Message_Renvoyé = "ID" + jobj.GetValue("id").ToString
                 Case Net.HttpStatusCode.BadRequest
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, Response.Content.ToString())
 
-                    test = "Erreur de requête"
+                    Message_Renvoyé = "Erreur de requête"
                 Case Net.HttpStatusCode.Unauthorized
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, Response.Content.ToString())
-                    test = "Accès non autorisé"
+                    Message_Renvoyé = "Accès non autorisé"
                 Case Else
-                    test = Response.StatusCode.ToString()
+                    Message_Renvoyé = Response.StatusCode.ToString()
             End Select
         Catch ex As Exception
             Ecriture_Log(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)
@@ -69,6 +69,6 @@ Public Class GLPI_ItemTicket
             Throw New ArgumentException(Me.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name + " - Erreur ID" & id & IIf(My.Settings.DEBUG_Appli, ": " + ex.Message, ""))
         End Try
 
-        Return test
+        Return Message_Renvoyé
     End Function
 End Class

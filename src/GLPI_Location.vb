@@ -173,23 +173,23 @@ Public Class GLPI_Location
                 Case HttpStatusCode.OK
                     ' The response is a single object, not an array, which is why it is parsed
                     ' as one GLPI_Location.
-                    Dim objet_json_string = JsonConvert.DeserializeObject(Of GLPI_Location)(response.Content.ToString)
+                    Dim tempLocation = JsonConvert.DeserializeObject(Of GLPI_Location)(response.Content.ToString)
 
                     ' Only these fields are copied. completename, level, building, room and
                     ' the other fields stay at their defaults.
-                    Me.id = objet_json_string.id
-                    Me.name = objet_json_string.name
-                    Me.entities_id = objet_json_string.entities_id
-                    Me.comment = objet_json_string.comment
+                    Me.id = tempLocation.id
+                    Me.name = tempLocation.name
+                    Me.entities_id = tempLocation.entities_id
+                    Me.comment = tempLocation.comment
 
-                    Me.address = objet_json_string.address
-                    Me.postcode = objet_json_string.postcode
-                    Me.town = objet_json_string.town
+                    Me.address = tempLocation.address
+                    Me.postcode = tempLocation.postcode
+                    Me.town = tempLocation.town
 
-                    Me.latitude = objet_json_string.latitude
-                    Me.longitude = objet_json_string.longitude
-                    Me.comment = objet_json_string.comment
-                    Me.is_recursive = objet_json_string.is_recursive
+                    Me.latitude = tempLocation.latitude
+                    Me.longitude = tempLocation.longitude
+                    Me.comment = tempLocation.comment
+                    Me.is_recursive = tempLocation.is_recursive
 
                 Case HttpStatusCode.BadRequest
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
@@ -243,21 +243,21 @@ Public Class GLPI_Location
                         Me.is_recursive = 0
                     Else
                         ' When several locations match, only the first one returned is used.
-                        Dim objet_json_string = objet_json(0)
+                        Dim tempLocation = objet_json(0)
 
-                        Me.id = objet_json_string.id
-                        Me.name = objet_json_string.name
-                        Me.entities_id = objet_json_string.entities_id
-                        Me.comment = objet_json_string.comment
+                        Me.id = tempLocation.id
+                        Me.name = tempLocation.name
+                        Me.entities_id = tempLocation.entities_id
+                        Me.comment = tempLocation.comment
 
-                        Me.address = objet_json_string.address
-                        Me.postcode = objet_json_string.postcode
-                        Me.town = objet_json_string.town
+                        Me.address = tempLocation.address
+                        Me.postcode = tempLocation.postcode
+                        Me.town = tempLocation.town
 
-                        Me.latitude = objet_json_string.latitude
-                        Me.longitude = objet_json_string.longitude
-                        Me.comment = objet_json_string.comment
-                        Me.is_recursive = objet_json_string.is_recursive
+                        Me.latitude = tempLocation.latitude
+                        Me.longitude = tempLocation.longitude
+                        Me.comment = tempLocation.comment
+                        Me.is_recursive = tempLocation.is_recursive
                     End If
 
 

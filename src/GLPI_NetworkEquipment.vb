@@ -66,13 +66,13 @@ Public Class GLPI_NetworkEquipment
         request.AddQueryParameter("session_token", Variable_GLPI.GLPI_API_SESSION_TOKEN)
 
         ' Création des données d'ajout de demandes instance de la classe GLPI_Input
-        Dim user As New GLPI_Input
+        Dim InputBody As New GLPI_Input
         ' The record is sent as the "input" member of the wrapper, which is the body shape the
         ' create and update calls use.
-        user.input = Me
+        InputBody.input = Me
 
         'Ajout des données à la requete
-        Dim JsonSerialized = JsonConvert.SerializeObject(user, Formatting.Indented, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore, .DefaultValueHandling = DefaultValueHandling.Ignore})
+        Dim JsonSerialized = JsonConvert.SerializeObject(InputBody, Formatting.Indented, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore, .DefaultValueHandling = DefaultValueHandling.Ignore})
         ' Ignoring default values drops every 0 integer and every null. A field set to 0 is
         ' therefore never sent, and a Put cannot reset it to 0. On creation, an id of 0 is left
         ' out of the body.

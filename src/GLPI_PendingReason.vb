@@ -140,17 +140,17 @@ Public Class GLPI_PendingReason
 
                     ' The result is held as Object, so the reads below are late-bound and resolved
                     ' at runtime.
-                    Dim ticketGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_PendingReason)(response.Content.ToString)
+                    Dim ResultGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_PendingReason)(response.Content.ToString)
 
                     ' is_recursive and links are not copied and keep their defaults.
-                    Me.id = ticketGLPI.id
-                    Me.name = ticketGLPI.name
-                    Me.entities_id = ticketGLPI.entities_id
-                    Me.followup_frequency = ticketGLPI.followup_frequency
-                    Me.followups_before_resolution = ticketGLPI.followups_before_resolution
-                    Me.itilfollowuptemplates_id = ticketGLPI.itilfollowuptemplates_id
-                    Me.solutiontemplates_id = ticketGLPI.solutiontemplates_id
-                    Me.comment = ticketGLPI.comment
+                    Me.id = ResultGLPI.id
+                    Me.name = ResultGLPI.name
+                    Me.entities_id = ResultGLPI.entities_id
+                    Me.followup_frequency = ResultGLPI.followup_frequency
+                    Me.followups_before_resolution = ResultGLPI.followups_before_resolution
+                    Me.itilfollowuptemplates_id = ResultGLPI.itilfollowuptemplates_id
+                    Me.solutiontemplates_id = ResultGLPI.solutiontemplates_id
+                    Me.comment = ResultGLPI.comment
                 Case HttpStatusCode.BadRequest 'Erreur 400
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                 Case HttpStatusCode.Unauthorized 'Erreur 401

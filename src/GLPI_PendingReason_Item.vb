@@ -136,17 +136,17 @@ Public Class GLPI_PendingReason_Item
 
                     ' The reads below are late-bound on Object, so each member is looked up at
                     ' runtime on the result.
-                    Dim ticketGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_PendingReason_Item)(response.Content.ToString)
+                    Dim ResultGLPI As Object = JsonConvert.DeserializeObject(Of GLPI_PendingReason_Item)(response.Content.ToString)
 
                     ' links is not copied and stays Nothing.
-                    Me.id = ticketGLPI.id
-                    Me.pendingreasons_id = ticketGLPI.pendingreasons_id
-                    Me.items_id = ticketGLPI.items_id
-                    Me.itemtype = ticketGLPI.itemtype
-                    Me.followup_frequency = ticketGLPI.followup_frequency
-                    Me.followups_before_resolution = ticketGLPI.followups_before_resolution
-                    Me.bump_count = ticketGLPI.bump_count
-                    Me.last_bump_date = ticketGLPI.last_bump_date
+                    Me.id = ResultGLPI.id
+                    Me.pendingreasons_id = ResultGLPI.pendingreasons_id
+                    Me.items_id = ResultGLPI.items_id
+                    Me.itemtype = ResultGLPI.itemtype
+                    Me.followup_frequency = ResultGLPI.followup_frequency
+                    Me.followups_before_resolution = ResultGLPI.followups_before_resolution
+                    Me.bump_count = ResultGLPI.bump_count
+                    Me.last_bump_date = ResultGLPI.last_bump_date
                 Case HttpStatusCode.BadRequest 'Erreur 400
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, response.Content.ToString)
                 Case HttpStatusCode.Unauthorized 'Erreur 401

@@ -65,17 +65,16 @@ Public Class GLPI_Phone
         Try
             'Execute Request
             response = client.Execute(MyRequest)
-            Dim statusCode = response.StatusCode
 
-            Select Case statusCode
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.Created
-                    Dim ticket_cree As JObject = JObject.Parse(response.Content)
+                    Dim ParsedResponse As JObject = JObject.Parse(response.Content)
                     'Maj de l'ID
-                    id = Val(ticket_cree.GetValue("id").ToString)
+                    id = Val(ParsedResponse.GetValue("id").ToString)
 
                     ' On success the result is "ID" plus the new id, for example "ID57". Any other
                     ' result is an error text or a status name, so callers must check the prefix.
-                    retour_fonction = "ID" & ticket_cree.GetValue("id").ToString
+                    retour_fonction = "ID" & ParsedResponse.GetValue("id").ToString
                 Case Net.HttpStatusCode.BadRequest
                     Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod.Name, response.Content.ToString)
                     retour_fonction = "Erreur de requête"
@@ -120,9 +119,8 @@ Public Class GLPI_Phone
         Try
             'Execute Request
             response = client.Execute(MyRequest)
-            Dim statusCode = response.StatusCode
 
-            Select Case statusCode
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.OK
 
                 Case Else
@@ -166,22 +164,21 @@ Public Class GLPI_Phone
             'Execute Request
             response = client.Execute(MyRequest)
 
-            Dim statusCode = response.StatusCode
-            Select Case statusCode
+            Select Case response.StatusCode
                 Case Net.HttpStatusCode.OK
-                    Dim Liste = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Phone)(response.Content.ToString)
+                    Dim tempPhone = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_Phone)(response.Content.ToString)
 
                     ' Only these fields are copied. All others keep their defaults, so a Put_GLPI
                     ' after loading sends just these plus any fields set since.
-                    Me.id = Liste.id
-                    entities_id = Liste.entities_id
-                    name = Liste.name
-                    comment = Liste.comment
-                    serial = Liste.serial
-                    otherserial = Liste.otherserial
-                    phonetypes_id = Liste.phonetypes_id
-                    phonemodels_id = Liste.phonemodels_id
-                    manufacturers_id = Liste.manufacturers_id
+                    Me.id = tempPhone.id
+                    entities_id = tempPhone.entities_id
+                    name = tempPhone.name
+                    comment = tempPhone.comment
+                    serial = tempPhone.serial
+                    otherserial = tempPhone.otherserial
+                    phonetypes_id = tempPhone.phonetypes_id
+                    phonemodels_id = tempPhone.phonemodels_id
+                    manufacturers_id = tempPhone.manufacturers_id
 
 
                 ' On any non-OK status the constructor only logs. The object stays with id 0 and
@@ -245,25 +242,24 @@ Public Class GLPI_Phone
             'Execute Request
             response = client.Execute(MyRequest)
 
-            Dim statusCode = response.StatusCode
-            Select Case statusCode
+            Select Case response.StatusCode
                 ' Accepts 206 as well as 200, since a limited range can come back as partial
                 ' content.
                 Case Net.HttpStatusCode.OK, Net.HttpStatusCode.PartialContent
                     ' An empty result array makes the (0) index throw. The Catch below turns that
                     ' into an ArgumentException.
-                    Dim Liste = Newtonsoft.Json.JsonConvert.
+                    Dim tempPhone = Newtonsoft.Json.JsonConvert.
                         DeserializeObject(Of GLPI_Phone())(response.Content.ToString)(0)
 
-                    id = Liste.id
-                    entities_id = Liste.entities_id
-                    name = Liste.name
-                    comment = Liste.comment
-                    serial = Liste.serial
-                    otherserial = Liste.otherserial
-                    phonetypes_id = Liste.phonetypes_id
-                    phonemodels_id = Liste.phonemodels_id
-                    manufacturers_id = Liste.manufacturers_id
+                    id = tempPhone.id
+                    entities_id = tempPhone.entities_id
+                    name = tempPhone.name
+                    comment = tempPhone.comment
+                    serial = tempPhone.serial
+                    otherserial = tempPhone.otherserial
+                    phonetypes_id = tempPhone.phonetypes_id
+                    phonemodels_id = tempPhone.phonemodels_id
+                    manufacturers_id = tempPhone.manufacturers_id
 
 
                 Case Net.HttpStatusCode.BadRequest

@@ -24,8 +24,8 @@ Public Class GLPI_PluginFieldsEntitysoplanning
         Req.AddHeader("Accept", "application/json")
         Req.AddHeader("app-token", Variable_GLPI.GLPI_API_APP_TOKEN)
         Req.AddQueryParameter("session_token", Variable_GLPI.GLPI_API_SESSION_TOKEN)
-        Dim Item1 As GLPI_Input = New GLPI_Input
-        Item1.input = Me
+        Dim InputBody As GLPI_Input = New GLPI_Input
+        InputBody.input = Me
 
         'Avant la conversion en JSON, supprimer les propriétés vides
         Dim settings As New JsonSerializerSettings()
@@ -34,7 +34,7 @@ Public Class GLPI_PluginFieldsEntitysoplanning
         ' no id, e.g. {"input": {"items_id": 5, "itemtype": "Entity", ...}}. It also means an
         ' items_id of 0 is never sent.
         settings.DefaultValueHandling = DefaultValueHandling.Ignore
-        Req.AddJsonBody(JsonConvert.SerializeObject(Item1,
+        Req.AddJsonBody(JsonConvert.SerializeObject(InputBody,
                                 Formatting.Indented,
                                 settings))
 
@@ -90,13 +90,13 @@ Public Class GLPI_PluginFieldsEntitysoplanning
         Req.AddHeader("Accept", "application/json")
         Req.AddHeader("app-token", Variable_GLPI.GLPI_API_APP_TOKEN)
         Req.AddQueryParameter("session_token", Variable_GLPI.GLPI_API_SESSION_TOKEN)
-        Dim Item1 As GLPI_Input = New GLPI_Input
-        Item1.input = Me
+        Dim InputBody As GLPI_Input = New GLPI_Input
+        InputBody.input = Me
         'Avant la conversion en JSON, supprimer les propriétés vides
         Dim settings As New JsonSerializerSettings()
         settings.NullValueHandling = NullValueHandling.Ignore
         settings.DefaultValueHandling = DefaultValueHandling.Ignore
-        Req.AddJsonBody(JsonConvert.SerializeObject(Item1,
+        Req.AddJsonBody(JsonConvert.SerializeObject(InputBody,
                                 Formatting.Indented,
                                 settings))
 
@@ -148,11 +148,11 @@ Public Class GLPI_PluginFieldsEntitysoplanning
                 Case HttpStatusCode.OK
                     ' Only four fields are copied. plugin_fields_containers_id and links keep
                     ' their defaults.
-                    Dim LUser = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsEntitysoplanning)(MyResponse.Content.ToString)
-                    Me.id = LUser.id
-                    Me.items_id = LUser.items_id
-                    Me.itemtype = LUser.itemtype
-                    Me.soplanningidprojetfield = LUser.soplanningidprojetfield
+                    Dim tempSoplanning = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsEntitysoplanning)(MyResponse.Content.ToString)
+                    Me.id = tempSoplanning.id
+                    Me.items_id = tempSoplanning.items_id
+                    Me.itemtype = tempSoplanning.itemtype
+                    Me.soplanningidprojetfield = tempSoplanning.soplanningidprojetfield
 
                 ' Error statuses are only logged. The constructor still returns normally, leaving
                 ' an object with id 0.
@@ -197,9 +197,9 @@ Public Class GLPI_PluginFieldsEntitysoplanning
             MyResponse = MyRestClient.Execute(Req)
             Select Case MyResponse.StatusCode
                 Case HttpStatusCode.OK
-                    Dim ListLDevices = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsEntitysoplanning())(MyResponse.Content.ToString)
+                    Dim Resultats = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsEntitysoplanning())(MyResponse.Content.ToString)
 
-                    For Each UnArticle In ListLDevices
+                    For Each UnArticle In Resultats
                         ' Here the string parameter is converted to match the integer field. A
                         ' non-numeric value raises an error that the Catch below rethrows as
                         ' ArgumentException. If no row matches, every field keeps its default and

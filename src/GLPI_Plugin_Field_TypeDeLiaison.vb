@@ -148,16 +148,16 @@ Public Class GLPI_PluginFieldsNetworkPortTypeliaison
 
                     ' Declared without a type, so the members read below are resolved at run time
                     ' against the result.
-                    Dim NetworkPort
-                    NetworkPort = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_PluginFieldsNetworkPortTypeliaison)(response.Content.ToString())
-                    Me.id = NetworkPort.id
-                    Me.items_id = NetworkPort.items_id
-                    Me.itemtype = NetworkPort.itemtype
+                    Dim TypeLiaison
+                    TypeLiaison = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_PluginFieldsNetworkPortTypeliaison)(response.Content.ToString())
+                    Me.id = TypeLiaison.id
+                    Me.items_id = TypeLiaison.items_id
+                    Me.itemtype = TypeLiaison.itemtype
                     ' Only these fields are copied. typedeliaisonfield and
                     ' plugin_fields_containers_id keep their defaults.
-                    Me.plugin_fields_typedeliaisonfielddropdowns_id = NetworkPort.plugin_fields_typedeliaisonfielddropdowns_id
-                    Me.masquedesousrseaufield = NetworkPort.masquedesousrseaufield
-                    Me.passerellefield = NetworkPort.passerellefield
+                    Me.plugin_fields_typedeliaisonfielddropdowns_id = TypeLiaison.plugin_fields_typedeliaisonfielddropdowns_id
+                    Me.masquedesousrseaufield = TypeLiaison.masquedesousrseaufield
+                    Me.passerellefield = TypeLiaison.passerellefield
 
                 Case System.Net.HttpStatusCode.BadRequest
                     'Message mal formé

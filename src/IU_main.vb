@@ -169,7 +169,7 @@ Public Class IU_main
     End Sub
 
     Private Sub GLPIToolBox_DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
-        Dim test As Boolean = False
+        Dim Installation_Reussie As Boolean = False
         Try
             'Archive non téléchargée : l'ancienne version est gardée
             If e.Error IsNot Nothing OrElse e.Cancelled Then Throw If(e.Error, New OperationCanceledException())
@@ -194,7 +194,7 @@ Public Class IU_main
             AjoutIcone()
 
             P_Affichage_Info("Installation Terminé !", False)
-            test = True
+            Installation_Reussie = True
 
         Catch ex As Exception
             P_Affichage_Info("L'installation à échouée !", False)
@@ -205,7 +205,7 @@ Public Class IU_main
         LB_fermeture.Text = "Fermeture dans " & Temps_Fermeture & " seconde(s)..."
         T_Fermeture.Enabled = True
 
-        If test Then Process.Start(path & "\GLPIToolBox.exe\GLPIToolBox.exe")
+        If Installation_Reussie Then Process.Start(path & "\GLPIToolBox.exe\GLPIToolBox.exe")
 
 
     End Sub
@@ -213,12 +213,12 @@ Public Class IU_main
     Sub AjoutIcone()
 
         Dim MonRaccourci As Object
-        Dim ObjetBaseDeRegistre As IWshRuntimeLibrary.IWshCollection
+        Dim DossiersSpeciaux As IWshRuntimeLibrary.IWshCollection
         Dim CheminBureau As String
 
         'Recuperation du chemin du bureau
-        ObjetBaseDeRegistre = New IWshRuntimeLibrary.WshShell().SpecialFolders
-        CheminBureau = ObjetBaseDeRegistre.Item("Desktop")
+        DossiersSpeciaux = New IWshRuntimeLibrary.WshShell().SpecialFolders
+        CheminBureau = DossiersSpeciaux.Item("Desktop")
 
         'Création du raccourci
         MonRaccourci = New IWshRuntimeLibrary.WshShell().CreateShortcut(CheminBureau & "\GLPIToolBox.lnk")
