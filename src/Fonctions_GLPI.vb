@@ -863,7 +863,7 @@ Module Fonctions_GLPI
 
     Public Function F_GLPI_Element(itemtype As String, items_id As Integer) As DataTable
         'Préparation de la requête
-        Dim client As New RestClient(GLPI_API_URL & "/Item_" & StrConv(itemtype, 3))
+        Dim client As New RestClient(GLPI_API_URL & "/Item_" & StrConv(itemtype, VbStrConv.ProperCase))
         Dim request As New RestRequest(Method.GET)
 
         request.AddHeader("Accept", "application/json")

@@ -26,9 +26,9 @@ Public Class GLPI_ContractItem
         Dim aux As New GLPI_Input
         aux.input = Me
 
-        ' Setting 1 means Ignore for both, so null and default fields such as id 0 are not sent
+        ' Ignore for both, so null and default fields such as id 0 are not sent
         ' and the server assigns the id.
-        request.AddJsonBody(JsonConvert.SerializeObject(aux, Formatting.Indented, New JsonSerializerSettings With {.NullValueHandling = 1, .DefaultValueHandling = 1}))
+        request.AddJsonBody(JsonConvert.SerializeObject(aux, Formatting.Indented, New JsonSerializerSettings With {.NullValueHandling = NullValueHandling.Ignore, .DefaultValueHandling = DefaultValueHandling.Ignore}))
 
         '------------------------------------------------
         'Execution de la requete

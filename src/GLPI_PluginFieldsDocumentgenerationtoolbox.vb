@@ -34,7 +34,7 @@ Public Class GLPI_PluginFieldsDocumentgenerationtoolbox
             ' Answers other than 200 are only logged; the object comes back with default values
             ' and no exception.
             Select Case RestResponse.StatusCode
-                Case 200 ' Ok
+                Case Net.HttpStatusCode.OK ' Ok
                     Dim Obj_GLPI_PluginFieldsDocumentgenerationtoolbox = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsDocumentgenerationtoolbox)(RestResponse.Content.ToString)
                     id = Obj_GLPI_PluginFieldsDocumentgenerationtoolbox.id
                     items_id = Obj_GLPI_PluginFieldsDocumentgenerationtoolbox.items_id
@@ -42,10 +42,10 @@ Public Class GLPI_PluginFieldsDocumentgenerationtoolbox
                     plugin_fields_containers_id = Obj_GLPI_PluginFieldsDocumentgenerationtoolbox.plugin_fields_containers_id
                     plugin_fields_typedegenerationfielddropdowns_id = Obj_GLPI_PluginFieldsDocumentgenerationtoolbox.plugin_fields_typedegenerationfielddropdowns_id
 
-                Case 400 'Bad Request
+                Case Net.HttpStatusCode.BadRequest 'Bad Request
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, RestResponse.Content.ToString)
 
-                Case 401 'Unauthorized
+                Case Net.HttpStatusCode.Unauthorized 'Unauthorized
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, RestResponse.Content.ToString)
 
                 Case Else
@@ -74,13 +74,10 @@ Public Class GLPI_PluginFieldsDocumentgenerationtoolbox
             RestResponse = client.Execute(request)
 
             Select Case RestResponse.StatusCode
-                Case 200 ' Ok
-                    Dim Obj_GLPI_Computer = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsDocumentgenerationtoolbox())(RestResponse.Content.ToString)
+                Case Net.HttpStatusCode.OK ' Ok
+                    Dim Resultats = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsDocumentgenerationtoolbox())(RestResponse.Content.ToString)
 
-                    ' An empty result array leaves Item Nothing and the loop below empty.
-                    Dim Item = Obj_GLPI_Computer.FirstOrDefault()
-
-                    For Each x In Obj_GLPI_Computer
+                    For Each x In Resultats
                         ' Only the first row whose items_id matches exactly is copied; if none
                         ' matches, the properties keep their defaults.
                         If x.items_id = items_id Then
@@ -93,10 +90,10 @@ Public Class GLPI_PluginFieldsDocumentgenerationtoolbox
                         End If
                     Next
 
-                Case 400 'Bad Request
+                Case Net.HttpStatusCode.BadRequest 'Bad Request
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, RestResponse.Content.ToString)
 
-                Case 401 'Unauthorized
+                Case Net.HttpStatusCode.Unauthorized 'Unauthorized
                     Log.Ecriture_Log(System.Reflection.MethodBase.GetCurrentMethod().Name, RestResponse.Content.ToString)
 
                 Case Else
