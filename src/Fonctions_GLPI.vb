@@ -273,9 +273,7 @@ Module Fonctions_GLPI
     Public Function F_Convert_MasqueToDecimale(masque As String) As String
         Dim masquearray() As String = masque.Split(".")
         If masquearray.Count = 4 Then
-            Dim binNum As Integer = 0
-            binNum = F_SumBinary(CInt(masquearray(0))) + F_SumBinary(CInt(masquearray(1))) + F_SumBinary(CInt(masquearray(2))) + F_SumBinary(CInt(masquearray(3)))
-            Return binNum.ToString
+            Return (F_SumBinary(CInt(masquearray(0))) + F_SumBinary(CInt(masquearray(1))) + F_SumBinary(CInt(masquearray(2))) + F_SumBinary(CInt(masquearray(3)))).ToString
         Else
             Return masque
         End If

@@ -31,8 +31,7 @@ Module Fonctions_Kizeo
 
         ' This returns the raw response body whatever the HTTP status, so callers must read it to
         ' detect a failure.
-        Dim reponse As String = Client_API.Execute(Req_API).Content.ToString
-        Return reponse
+        Return Client_API.Execute(Req_API).Content.ToString
 
     End Function
 

@@ -11,8 +11,7 @@ Module Fonctions_Image
         Dim ImageInMemory = New MemoryStream(ByteArray, 0, ByteArray.Length)
         ' The stream is kept open because Image.FromStream needs it for the whole lifetime of the
         ' returned image; a null array throws.
-        Dim imgReturn As System.Drawing.Image = System.Drawing.Image.FromStream(ImageInMemory, True)
-        Return imgReturn
+        Return System.Drawing.Image.FromStream(ImageInMemory, True)
     End Function
 #End Region
 

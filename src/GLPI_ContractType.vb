@@ -33,7 +33,7 @@ Public Class GLPI_ContractType
             Reponse = client.Execute(request)
             Select Case Reponse.StatusCode
                 Case Net.HttpStatusCode.OK
-                    Dim tmp_obj = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_ProjectType)(Reponse.Content.ToString)
+                    Dim tmp_obj = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GLPI_ContractType)(Reponse.Content.ToString)
                     ' Only id, name and comment are filled; date_mod and date_creation stay
                     ' Nothing.
                     id = tmp_obj.id

@@ -137,7 +137,7 @@ Public Class GLPI_Document
         requestGet.AddHeader("Accept", "application/json")
         requestGet.AddHeader("app-token", GLPI_API_APP_TOKEN)
         requestGet.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
-        Dim response = DirectCast(Nothing, IRestResponse)
+        Dim response As IRestResponse = Nothing
 
         'Call REST API     
         Try
@@ -187,7 +187,7 @@ Public Class GLPI_Document
         requestGet.AddHeader("Accept", "application/json")
         requestGet.AddHeader("app-token", GLPI_API_APP_TOKEN)
         requestGet.AddQueryParameter("session_token", GLPI_API_SESSION_TOKEN)
-        Dim response = DirectCast(Nothing, IRestResponse)
+        Dim response As IRestResponse = Nothing
 
         'Call REST API     
         Try

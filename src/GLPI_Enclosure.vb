@@ -227,7 +227,7 @@ Public Class GLPI_Enclosure
                 If IsNumeric(Mid(searchText, 4)) = True Then
                     request.AddQueryParameter("searchText[otherserial]", Format(Val(Mid(searchText, 4)), "0000000"))
                 Else
-                    request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4).ToString)
+                    request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4))
                 End If
             Else
                 ' Any text without the prefix is matched against the serial number.

@@ -241,7 +241,7 @@ Public Class GLPI_NetworkEquipment
                 ' digits.
                 request.AddQueryParameter("searchText[otherserial]", Format(Val(Mid(searchText, 4)), "0000000"))
             Else
-                request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4).ToString)
+                request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4))
             End If
         Else
             request.AddQueryParameter("searchText[serial]", searchText)

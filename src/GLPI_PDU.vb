@@ -375,7 +375,7 @@ Public Class GLPI_PDU
             If IsNumeric(Mid(searchText, 4)) Then
                 request.AddQueryParameter("searchText[otherserial]", Format(Val(Mid(searchText, 4)), "0000000"))
             Else
-                request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4).ToString)
+                request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4))
             End If
         Else
             request.AddQueryParameter("searchText[serial]", searchText)

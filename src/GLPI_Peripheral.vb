@@ -209,7 +209,7 @@ Public Class GLPI_Peripheral
                 ' for "0000042".
                 request.AddQueryParameter("searchText[otherserial]", Format(Val(Mid(searchText, 4)), "0000000"))
             Else
-                request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4).ToString)
+                request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4))
             End If
         Else
             ' Anything else is searched as a serial number.

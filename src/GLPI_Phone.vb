@@ -227,7 +227,7 @@ Public Class GLPI_Phone
                 MyRequest.AddQueryParameter("searchText[otherserial]", Format(Val(Mid(searchText, 4)), "0000000"))
             Else
                 'CONTIENT PAS DE NUMERO
-                MyRequest.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4).ToString)
+                MyRequest.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4))
             End If
 
         Else

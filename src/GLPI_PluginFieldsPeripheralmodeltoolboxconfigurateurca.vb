@@ -112,8 +112,6 @@ Public Class GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca
                 Case HttpStatusCode.OK
                     '200
                     Dim GLPI_List = JsonConvert.DeserializeObject(Of GLPI_PluginFieldsPeripheralmodeltoolboxconfigurateurca())(response.Content.ToString())
-                    ' An empty JSON array leaves GLPI_Element Nothing and the loop below empty.
-                    Dim GLPI_Element = GLPI_List.FirstOrDefault()
                     ' The first element with an equal items_id is used, and itemtype is not
                     ' compared again. If none match, every field keeps its default and id stays 0.
                     For Each GLPI_Element In GLPI_List

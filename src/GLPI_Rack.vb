@@ -211,7 +211,7 @@ Public Class GLPI_Rack
                 ' "0000042".
                 Request.AddQueryParameter("searchText[otherserial]", Format(Val(Mid(searchText, 4)), "0000000"))
             Else
-                Request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4).ToString)
+                Request.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4))
             End If
 
         Else

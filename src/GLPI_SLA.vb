@@ -44,7 +44,7 @@ Public Class GLPI_SLA
                     ' The response is parsed into a separate instance and copied over, since a
                     ' constructor cannot replace Me. date_mod, date_creation and links are not
                     ' copied and stay empty.
-                    Dim tmp_SLA As Object = DirectCast(JsonConvert.DeserializeObject(Of GLPI_SLA)(response.Content.ToString), GLPI_SLA)
+                    Dim tmp_SLA As Object = JsonConvert.DeserializeObject(Of GLPI_SLA)(response.Content.ToString)
 
                     Me.id = tmp_SLA.id
                     Me.entities_id = tmp_SLA.entities_id

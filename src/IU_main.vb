@@ -122,7 +122,7 @@ Public Class IU_main
 
             If System.IO.File.Exists(path & "\GLPIToolBox.exe\GLPIToolBox.exe") Then
                 'Verification si mise à jours nécessaire
-                If FileVersionInfo.GetVersionInfo(path & "\GLPIToolBox.exe\GLPIToolBox.exe").FileVersion.ToString <> fichierjson.GLPIToolBox_VERSION Then Update_soft = True
+                If FileVersionInfo.GetVersionInfo(path & "\GLPIToolBox.exe\GLPIToolBox.exe").FileVersion <> fichierjson.GLPIToolBox_VERSION Then Update_soft = True
 
             Else
                 Update_soft = True

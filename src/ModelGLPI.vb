@@ -223,7 +223,7 @@ Public Class GLPI_Computer
             If IsNumeric(Mid(searchText, 4)) Then
                 requestREST.AddQueryParameter("searchText[otherserial]", Format(Val(Mid(searchText, 4)), "0000000"))
             Else
-                requestREST.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4).ToString)
+                requestREST.AddQueryParameter("searchText[otherserial]", Mid(searchText, 4))
             End If
         Else
             ' Without the prefix, the whole trimmed text is matched against serial.

@@ -50,7 +50,7 @@ Public Class SOPlanning_Project
         Catch ex As Exception
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & id)
             If My.Settings.DEBUG_Appli = True Then
-                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "" & ex.Message)
+                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
             ' The exception message carries ex.Message only when DEBUG_Appli is on.
             Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & id & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
@@ -104,7 +104,7 @@ Public Class SOPlanning_Project
             ' so this log can show an empty ID.
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & Me.id)
             If My.Settings.DEBUG_Appli = True Then
-                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "" & ex.Message)
+                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
             Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & Me.id & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
         End Try
@@ -183,7 +183,7 @@ Public Class SOPlanning_Task
         Catch ex As Exception
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & task_id)
             If My.Settings.DEBUG_Appli = True Then
-                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "" & ex.Message)
+                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
             Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & task_id & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
         End Try
@@ -249,7 +249,7 @@ Public Class SOPlanning_Task
         Catch ex As Exception
             Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Erreur ID" & task_id)
             If My.Settings.DEBUG_Appli = True Then
-                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, "" & ex.Message)
+                Ecriture_Log(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message)
             End If
             Throw New ArgumentException(Me.ToString & " " & System.Reflection.MethodBase.GetCurrentMethod().Name & " - Erreur ID" & task_id & IIf(My.Settings.DEBUG_Appli = True, ": " & ex.Message, ""))
         End Try

@@ -47,18 +47,14 @@ Public Class RSA
         Using csp As RSACryptoServiceProvider = New RSACryptoServiceProvider()
         csp.FromXmlString(xmlPublicKey)
 
-        Dim ret As String
-        Dim rp As RSAParameters
-
-        rp = csp.ExportParameters(False)
+        Dim rp As RSAParameters = csp.ExportParameters(False)
 
         Dim key As New RsaKeyParameters(False, New BigInteger(1, rp.Modulus), New BigInteger(1, rp.Exponent))
         Dim sw As New IO.StringWriter()
         Dim pemWriter As New PemWriter(sw)
         pemWriter.WriteObject(key)
-        ret = sw.ToString()
 
-        Return ret
+        Return sw.ToString()
         End Using
     End Function
 
